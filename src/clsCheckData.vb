@@ -1,6 +1,6 @@
 Imports System.Data.OleDb
 Imports System.IO
-Imports NORNERIO.MultiBaseCS.Tables
+Imports AK.MultiBaseCS.Tables
 Imports DevExpress.XtraEditors.Filtering
 
 ''' <summary>

@@ -1,5 +1,5 @@
-Imports NORNERIO.Standard.Components.clsGlobalFunctions
-Imports NORNERIO.Standard.Controls.DevEx
+Imports AK.Standard.Components.clsGlobalFunctions
+Imports AK.Standard.Controls.DevEx
 
 ''' <summary>
 ''' Imports observations and survey events from an external Access source into the application

@@ -6,5 +6,8 @@ Public Enum eImportResult
     Erfolgreich = 1
     Benutzerabbruch = 2
     Fehler = 3
+    DatenbankIstLeer = 4
+    DateiNichtVorhanden = 5
+    KeineInformationenImportierbar = 6
 
 End Enum

@@ -393,6 +393,8 @@ Public Class frmMain
 
             .AddBigButton(MyGroup, "Herkunft" & vbNewLine & "anlegen", eMenu.cCreateHerkunft, 0, eIcons16.Datenbankkonstrukt16, eIcons32.Datenbankkonstrukt32, "Erstellt in der Zieldatenbank die Herkunft und mappt diese in der Quell-Datenbank. Bitte zuerst die Datenaufbereitung durchführen!", "Herkunft anlegen", Keys.None, "", BarItemVisibility.Always, True, AddressOf Menu_Clicked)
 
+            .AddBigButton(MyGroup, "Orte" & vbNewLine & "anlegen", eMenu.cCreateOrte, 0, eIcons16.Datenbankkonstrukt16, eIcons32.Datenbankkonstrukt32, "Erstellt in der Zieldatenbank die Orte und mappt diese in der Quell-Datenbank. Bitte zuerst die Datenaufbereitung durchführen!", "Orte anlegen", Keys.None, "", BarItemVisibility.Always, True, AddressOf Menu_Clicked)
+
             .AddBigButton(MyGroup, "Ausgangsdaten" & vbNewLine & "prüfen", eMenu.cCheckData, 0, eIcons16.Kontrollieren16, eIcons32.Kontrollieren32, "Prüft die angegebene Quell-Datenbank auf Plausibilität.", "Ausgangsdaten prüfen", Keys.None, "", BarItemVisibility.Always, True, AddressOf Menu_Clicked, True)
 
             MyGroup = .AddGroup(MyPage, "Import", 1002, 0, eIcons32.BlankPage32, "Startet den Bulk-Import oder bricht den laufenden Vorgang ab", True)
