@@ -1877,13 +1877,13 @@ Public Class clsImport
                         End If
                     End If
 
-                    If qListFields.Contains("F_Fangefekttivitaet".ToLower) Then
-                        sDate = NZ(qRow.Item("F_Fangefekttivitaet"), "")
+                    If qListFields.Contains("F_Fangeffektivitaet".ToLower) Then
+                        sDate = NZ(qRow.Item("F_Fangeffektivitaet"), "")
                         If NZ(sDate, "").ToString <> "" Then
                             ' The value is stored both as text and as selection ID after integer
                             ' conversion, so '3' gives '3' and 3. Text that is not numeric throws
                             ' and ends the import.
-                            qObj.Details.Add(123, CStr(CInt(NZ(qRow.Item("F_Fangefekttivitaet").ToString, 0))), CInt(NZ(qRow.Item("F_Fangefekttivitaet").ToString, 0)))
+                            qObj.Details.Add(123, CStr(CInt(NZ(qRow.Item("F_Fangeffektivitaet").ToString, 0))), CInt(NZ(qRow.Item("F_Fangeffektivitaet").ToString, 0)))
                         End If
                     End If
                 End With

@@ -1,10 +1,17 @@
-' Stand-in for the maker's MultiBaseCS observer, origin and collection objects
+' Stand-in for the maker's MultiBaseCS observer, origin, collection and place objects
 ' (AK/NORNERIO.MultiBaseCS.BaseClasses), which are not available: records of the target database.
+' Store inserts the record, with a new GUID when none was given.
+Imports AK.Standard.Components
+
 Namespace Global.AK.MultiBaseCS.BaseClasses
 
     Public Class clsBeobachter
 
+        Private ReadOnly _App As clsApplication
+
         Public Sub New(ByVal App As clsApplication, Optional ByVal GUID_Beobachter As String = "")
+            _App = App
+            Me.GUID_Beobachter = GUID_Beobachter
         End Sub
 
         Public Property GUID_Beobachter As String
@@ -13,14 +20,21 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public Property Nachname As String
 
         Public Function Store(Optional ByVal b1 As Boolean = False, Optional ByVal b2 As Boolean = False) As Boolean
-            Throw New NotImplementedException()
+            If GUID_Empty(GUID_Beobachter) Then GUID_Beobachter = Guid.NewGuid.ToString
+            GUID_Beobachter = FormatGUID_Std(GUID_Beobachter)
+            InsertZiel(_App, "tblBeobachter", "GUID_Beobachter", GUID_Beobachter, "Beobachter", Beobachter, "Vorname", Vorname, "Nachname", Nachname)
+            Return True
         End Function
 
     End Class
 
     Public Class clsHerkunft
 
+        Private ReadOnly _App As clsApplication
+
         Public Sub New(ByVal App As clsApplication, Optional ByVal GUID_Herkunft As String = "")
+            _App = App
+            Me.GUID_Herkunft = GUID_Herkunft
         End Sub
 
         Public Property GUID_Herkunft As String
@@ -30,28 +44,53 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public Property Bemerkung As String
 
         Public Function Store(Optional ByVal b1 As Boolean = False) As Boolean
-            Throw New NotImplementedException()
+            If GUID_Empty(GUID_Herkunft) Then GUID_Herkunft = Guid.NewGuid.ToString
+            GUID_Herkunft = FormatGUID_Std(GUID_Herkunft)
+            InsertZiel(_App, "tblHerkunft", "GUID_Herkunft", GUID_Herkunft, "Herkunft", Herkunft, "Kontakt", Kontakt,
+                       "Erfassungstyp", Erfassungstyp, "Bemerkung", Bemerkung)
+            Return True
         End Function
 
     End Class
 
     Public Class clsSammlung
 
+        Private ReadOnly _App As clsApplication
+
         Public Sub New(ByVal App As clsApplication)
+            _App = App
         End Sub
 
-        Public Property GUID_Sammlung As String
+        Public Property GUID_Sammlung As String = ""
         Public Property Sammlung As String
 
         Public Function Store(Optional ByVal b1 As Boolean = False) As Boolean
-            Throw New NotImplementedException()
+            If GUID_Empty(GUID_Sammlung) Then GUID_Sammlung = Guid.NewGuid.ToString
+            GUID_Sammlung = FormatGUID_Std(GUID_Sammlung)
+            InsertZiel(_App, "tblSammlung", "GUID_Sammlung", GUID_Sammlung, "Sammlung", Sammlung)
+            Return True
         End Function
 
     End Class
 
+    ''' <summary>
+    ''' A place (tblOrte) with its point in tblGeometrie.
+    ''' </summary>
     Public Class clsOrt
 
+        Private ReadOnly _App As clsApplication
+        Private ReadOnly _GUID_Ort As String
+        Private _ID_Ortstyp As Integer
+        Private _HasCoordinates As Boolean
+        Private _xWGS84 As Double
+        Private _yWGS84 As Double
+
+        ''' <summary>
+        ''' The program always passes Load = False (a new place), so nothing is loaded.
+        ''' </summary>
         Public Sub New(ByVal App As clsApplication, ByVal GUID_Ort As String, ByVal Load As Boolean)
+            _App = App
+            _GUID_Ort = FormatGUID_Std(GUID_Ort)
         End Sub
 
         Public Property Ortsbezeichnung As String
@@ -59,15 +98,25 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public Property ID_Gewaessertyp As Integer
 
         Public Sub SetNewOrt(ByVal X As Double, ByVal Y As Double, ByVal EPSG As Integer)
-            Throw New NotImplementedException()
+            With _App.NetObjects.Fundpunkt
+                .SetNewFundpunkt(X, Y, EPSG)
+                _HasCoordinates = .HasCoordinates
+                _xWGS84 = .X
+                _yWGS84 = .Y
+            End With
         End Sub
 
         Public Sub Mapping_ID_Ortstyp_Add(ByVal ID_Ortstyp As Integer)
-            Throw New NotImplementedException()
+            _ID_Ortstyp = ID_Ortstyp
         End Sub
 
         Public Function Store() As Boolean
-            Throw New NotImplementedException()
+            InsertZiel(_App, "tblOrte", "GUID_Ort", _GUID_Ort, "Ortsbezeichnung", Ortsbezeichnung, "ID_Ortstyp", _ID_Ortstyp,
+                       "ID_Toleranz", ID_Toleranz, "ID_Gewaessertyp", ID_Gewaessertyp)
+            If _HasCoordinates Then
+                InsertZiel(_App, "tblGeometrie", "GUID_Ort", _GUID_Ort, "xWGS84", _xWGS84, "yWGS84", _yWGS84)
+            End If
+            Return True
         End Function
 
     End Class

@@ -1,109 +1,89 @@
 ' Stand-in for the maker's MultiBaseCS single-observation classes (AK/NORNERIO.MultiBaseCS.BaseClasses),
-' which are not available. clsImport.Import uses them; the window does not reach it.
+' which are not available. clsImport.Import uses them; the window does not reach it. They store
+' through the code of their bulk counterparts (clsMultiImport_Beobachtung, modZiel.WriteDetail).
+Imports System.Reflection
+Imports AK.Standard.Components
+
 Namespace Global.AK.MultiBaseCS.BaseClasses
 
+    ''' <summary>
+    ''' One observation, stored at once by Store. The program reuses one object for all rows and
+    ''' sets GUID_Daten for each: that starts a new observation.
+    ''' </summary>
     Public Class clsBeobachtung
+        Inherits clsMultiImport_Beobachtung
 
         Public Sub New(ByVal App As clsApplication, ByVal GUID_Daten As String)
+            MyBase.New(App, GUID_Daten)
         End Sub
 
-        Public Property GUID_Daten As String
-        Public ReadOnly Property ID_Daten As Integer
-        Public Property ID_Kategorie As Integer
-        Public Property ID_Art As Integer
-        Public Property ID_Art_Negativnachweis As Integer
-        Public Property Merkmal As String
-        Public Property Flag_LastImport As Boolean
-        Public Property GUID_Import As String
-        Public Property Datum As Object
-        Public Property Monat As Integer
-        Public Property Jahr As Integer
-        Public Property GUID_Beobachter As String = ""
-        Public Property GUID_Bestimmer As String = ""
-        Public Property GUID_Sammlung As String = ""
-        Public Property GUID_Herkunft As String = ""
-        Public Property Quelle As String
-        Public Property Ortsbezeichnung As String = ""
-        Public Property Biotop As String
-        Public Property Region As String
-        Public Property Hoehe As Integer
-        Public Property ID_Toleranz As Integer
-        Public Property AnzahlMin As Integer
-        Public Property AnzahlMax As Integer
-        Public Property AnzahlMaennlich As Integer
-        Public Property AnzahlWeiblich As Integer
-        Public Property AnzahlJuvenil As Integer
-        Public Property AnzahlAdult As Integer
-        Public ReadOnly Property AnzahlDetails As String
-        Public Property Allochthonie As Boolean
-        Public Property Ringnummer As String
-        Public Property LenUnterarm As Double
-        Public Property Masse As Double
-        Public Property Len5Finger As Double
-        Public Property LenDaumen As Double
-        Public Property sDBHerkunft As String
-        Public Property ReferenzNr As String
-        Public Property GUID_Datenbankherkunft As String
-        Public Property ID_Nachweistyp As Integer
-        Public Property ID_Reproduktion As Integer
-        Public Property ID_Einheit As Integer
-        Public Property ID_Verhalten As Integer
-        Public Property ID_Besatz As Integer
-        Public Property ID_Revierstatus As Integer
-        Public Property ID_Qualitaet As Integer
-        Public Property ID_GenauigkeitAnzahl As Integer
-        Public Property ID_GenauigkeitDatum As Integer
+        ''' <summary>
+        ''' Setting it gives every value that of a new observation with this GUID_Daten.
+        ''' </summary>
+        Public Shadows Property GUID_Daten As String
+            Get
+                Return MyBase.GUID_Daten
+            End Get
+            Set(ByVal value As String)
+                Dim qNeu As New clsMultiImport_Beobachtung(_App, value)
+                For Each qFeld As FieldInfo In GetType(clsMultiImport_Beobachtung).GetFields(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+                    qFeld.SetValue(Me, qFeld.GetValue(qNeu))
+                Next
+                LastCanStoreErrors.Clear()
+            End Set
+        End Property
+
+        Public Property Ortsbezeichnung As String
+            Get
+                Return _Ortsbezeichnung
+            End Get
+            Set(ByVal value As String)
+                _Ortsbezeichnung = value
+            End Set
+        End Property
+
         Public ReadOnly Property LastCanStoreErrors As New List(Of String)
 
         Public Sub Set_Negativnachweis(ByVal ID_Kategorie As Integer, ByVal ID_Art_Negativnachweis As Integer)
-            Throw New NotImplementedException()
+            SetNegativnachweis(ID_Kategorie, ID_Art_Negativnachweis)
         End Sub
 
         Public Sub Add_DummyArt(ByVal ID_Kategorie As Integer, ByVal Name As String)
-            Throw New NotImplementedException()
+            SetDummyArt(ID_Kategorie, Name)
         End Sub
 
         Public Sub Add_WeitereBeobachter(ByVal Name As String)
-            Throw New NotImplementedException()
+            Zusatz.WeitereBeobachter = Anhaengen(Zusatz.WeitereBeobachter, Name, ", ")
         End Sub
 
         Public Sub Set_GUID_Ort(ByVal GUID_Ort As String, ByVal Flag_Basisort As Boolean)
-            Throw New NotImplementedException()
+            SetGUID_Ort(GUID_Ort, Flag_Basisort)
         End Sub
 
-        Public Sub Add_Ortsbezeichnung(ByVal Text As String)
-            Throw New NotImplementedException()
+        Public Overloads Sub Add_Bemerkung(ByVal Text As String)
+            Add_Bemerkung(Text, "")
         End Sub
 
-        Public Sub SetNewFundpunkt(ByVal X As Double, ByVal Y As Double, ByVal EPSG As Integer)
-            Throw New NotImplementedException()
-        End Sub
-
-        Public Sub SetNewFundpunktTK25(ByVal MTB As Object, ByVal MTBQ As Object)
-            Throw New NotImplementedException()
-        End Sub
-
-        Public Sub Add_AnzahlDetails(ByVal Text As String)
-            Throw New NotImplementedException()
-        End Sub
-
-        Public Sub Add_Bemerkung(ByVal Text As String)
-            Throw New NotImplementedException()
-        End Sub
-
-        Public Sub Add_Leerzeile_Bemerkung()
-            Throw New NotImplementedException()
-        End Sub
-
+        ''' <summary>
+        ''' Writes the observation with the number after the target's highest ID_Daten.
+        ''' </summary>
         Public Function Store(ByVal b1 As Boolean) As Boolean
-            Throw New NotImplementedException()
+            ID_Daten = CInt(NZ(_App.NetObjects.Access.DMax(_App.Database.OLEDBConnection, "ID_Daten", "tblDaten", "", 0, _App.Database.OLEDBTransaction, True), 0)) + 1
+            Write()
+            Return True
         End Function
 
     End Class
 
     Public Class clsDetail
 
+        Private ReadOnly _App As clsApplication
+
+        ''' <summary>
+        ''' The category is not needed to store the detail.
+        ''' </summary>
         Public Sub New(ByVal App As clsApplication, ByVal ID_Kategorie As Integer)
+            _App = App
         End Sub
 
         Public Property ID_UF As Integer
@@ -113,7 +93,8 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public ReadOnly Property LastCanStoreErrors As New List(Of String)
 
         Public Function Store(ByVal b1 As Boolean) As Boolean
-            Throw New NotImplementedException()
+            WriteDetail(_App, GUID_Daten, ID_UF, UserItem, Wert)
+            Return True
         End Function
 
     End Class
