@@ -62,7 +62,7 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
                 Case 3034
                     Return "PROJCS[""ETRS89 / LCC Europe""," & ETRS89 & ",PROJECTION[""Lambert_Conformal_Conic_2SP""],PARAMETER[""latitude_of_origin"",52],PARAMETER[""central_meridian"",10],PARAMETER[""standard_parallel_1"",35],PARAMETER[""standard_parallel_2"",65],PARAMETER[""false_easting"",4000000],PARAMETER[""false_northing"",2800000],UNIT[""metre"",1]]"
                 Case 3035
-                    Return "PROJCS[""ETRS89 / LAEA Europe""," & ETRS89 & ",PROJECTION[""Lambert_Azimuthal_Equal_Area""],PARAMETER[""latitude_of_center"",52],PARAMETER[""longitude_of_center"",10],PARAMETER[""false_easting"",4321000],PARAMETER[""false_northing"",3210000],UNIT[""metre"",1]]"
+                    Return "PROJCS[""ETRS89 / LAEA Europe""," & ETRS89 & ",PROJECTION[""Lambert_Azimuthal_Equal_Area""],PARAMETER[""latitude_of_origin"",52],PARAMETER[""central_meridian"",10],PARAMETER[""false_easting"",4321000],PARAMETER[""false_northing"",3210000],UNIT[""metre"",1]]"
                 Case 3068
                     Return "PROJCS[""DHDN / Soldner Berlin""," & DHDN & ",PROJECTION[""Cassini_Soldner""],PARAMETER[""latitude_of_origin"",52.4186482777778],PARAMETER[""central_meridian"",13.6272036666667],PARAMETER[""false_easting"",40000],PARAMETER[""false_northing"",10000],UNIT[""metre"",1]]"
             End Select
