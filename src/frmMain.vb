@@ -1364,7 +1364,7 @@ Public Class frmMain
 
             _TransformData = New clsTransformData
 
-            _TransformData.TransformDataSQL(_qOLECnn, _App, sErrorMessage, ListItem.SourceTable, ListItem.CreateAufnahme)
+            Result = _TransformData.TransformDataSQL(_qOLECnn, _App, sErrorMessage, ListItem.SourceTable, ListItem.CreateAufnahme)
 
             _InProgress = False
 

@@ -14,8 +14,16 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public ReadOnly Property Version As New clsVersion
         Public ReadOnly Property NetObjects As New clsNetObjects
 
+        ''' <summary>
+        ''' Appends the error to ErrorLog.txt beside the program: it is called after the target is closed.
+        ''' </summary>
         Public Sub AddErrorLog(ByVal Message As String, ByVal ModulFullname As String, ByVal MethodName As String, ByVal StackTrace As String, ByVal CallList As String, ByVal DebugInfo As String)
-            Throw New NotImplementedException()
+            Dim sFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ErrorLog.txt")
+            WriteLogLineToFile(sFile, Message)
+            WriteLineToFile(sFile, ModulFullname & "." & MethodName)
+            WriteLineToFile(sFile, StackTrace)
+            WriteLineToFile(sFile, CallList)
+            WriteLineToFile(sFile, DebugInfo)
         End Sub
 
     End Class
@@ -29,24 +37,43 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public Property OLEDBTransaction As OleDbTransaction
         Public Property CommandTimeOut As Integer = 500
 
+        ''' <summary>
+        ''' Opens the target file (an .mdb, or a .udl naming one); fails when it cannot be opened.
+        ''' </summary>
         Public Sub ConnectDataBase(ByVal FileName As String, ByVal Exclusive As Boolean, ByVal Open As Boolean, ByVal Password As String)
-            Throw New NotImplementedException()
+            OLEDBConnection = New OleDbConnection("Data Source=" & FileName)
+            OLEDBConnection.Open()
         End Sub
 
         Public Sub BeginTransaction()
-            Throw New NotImplementedException()
+            OLEDBTransaction = OLEDBConnection.BeginTransaction()
         End Sub
 
+        ''' <summary>
+        ''' Changes nothing when no transaction is open.
+        ''' </summary>
         Public Sub CommitTransaction()
-            Throw New NotImplementedException()
+            If OLEDBTransaction Is Nothing Then Exit Sub
+            OLEDBTransaction.Commit()
+            OLEDBTransaction = Nothing
         End Sub
 
+        ''' <summary>
+        ''' Changes nothing when no transaction is open.
+        ''' </summary>
         Public Sub RollbackTransaction()
-            Throw New NotImplementedException()
+            If OLEDBTransaction Is Nothing Then Exit Sub
+            OLEDBTransaction.Rollback()
+            OLEDBTransaction = Nothing
         End Sub
 
+        ''' <summary>
+        ''' Closes the target, rolling back an open transaction; a second call changes nothing.
+        ''' </summary>
         Public Sub CloseConnection()
-            Throw New NotImplementedException()
+            OLEDBConnection?.Close()
+            OLEDBConnection = Nothing
+            OLEDBTransaction = Nothing
         End Sub
 
     End Class
@@ -59,8 +86,13 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
             _App = App
         End Sub
 
+        ''' <summary>
+        ''' The admin user of the target, read by LoadAdmin.
+        ''' </summary>
+        Public ReadOnly Property GUID_Benutzer As String
+
         Public Sub LoadAdmin()
-            Throw New NotImplementedException()
+            _GUID_Benutzer = NZ(_App.NetObjects.Access.DLookup(_App.Database.OLEDBConnection, "GUID_Benutzer", "tblBenutzer", "Flag_Admin <> 0"), "").ToString
         End Sub
 
     End Class
