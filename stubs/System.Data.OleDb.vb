@@ -12,10 +12,9 @@ Namespace Global.System.Data.OleDb
         Implements IDisposable
 
         ''' <summary>
-        ''' The SQLite connection while open, and the transaction opened on it.
+        ''' The SQLite connection. Its transaction is the connection's: every command runs inside it.
         ''' </summary>
         Friend Sqlite As SqliteConnection
-        Friend Transaction As OleDbTransaction
 
         ''' <summary>
         ''' The Jet functions that the criteria use; SQLite binds them to every connection opened later.
@@ -24,9 +23,6 @@ Namespace Global.System.Data.OleDb
             SqliteFunction.RegisterFunction(GetType(JetLen))
             SqliteFunction.RegisterFunction(GetType(JetYear))
             SqliteFunction.RegisterFunction(GetType(JetIsDate))
-        End Sub
-
-        Public Sub New()
         End Sub
 
         Public Sub New(ByVal ConnectionString As String)
@@ -66,12 +62,10 @@ Namespace Global.System.Data.OleDb
         ''' </summary>
         Public Sub Close()
             If Sqlite IsNot Nothing Then Sqlite.Close()
-            Transaction = Nothing
         End Sub
 
         Public Function BeginTransaction() As OleDbTransaction
-            Transaction = New OleDbTransaction(Me, Sqlite.BeginTransaction())
-            Return Transaction
+            Return New OleDbTransaction(Sqlite.BeginTransaction())
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -86,22 +80,18 @@ Namespace Global.System.Data.OleDb
 
     Public Class OleDbTransaction
 
-        Private ReadOnly _Connection As OleDbConnection
-        Friend ReadOnly Sqlite As SqliteTransaction
+        Private ReadOnly _Sqlite As SqliteTransaction
 
-        Friend Sub New(ByVal Connection As OleDbConnection, ByVal Sqlite As SqliteTransaction)
-            _Connection = Connection
-            Me.Sqlite = Sqlite
+        Friend Sub New(ByVal Sqlite As SqliteTransaction)
+            _Sqlite = Sqlite
         End Sub
 
         Public Sub Commit()
-            Sqlite.Commit()
-            _Connection.Transaction = Nothing
+            _Sqlite.Commit()
         End Sub
 
         Public Sub Rollback()
-            Sqlite.Rollback()
-            _Connection.Transaction = Nothing
+            _Sqlite.Rollback()
         End Sub
 
     End Class
@@ -171,12 +161,10 @@ Namespace Global.System.Data.OleDb
         End Function
 
         ''' <summary>
-        ''' The SQLite command: the SQL in SQLite's dialect, the ? values in order, inside the
-        ''' connection's open transaction.
+        ''' The SQLite command: the SQL in SQLite's dialect, the ? values in order.
         ''' </summary>
         Private Function ToSqlite() As SqliteCommand
             Dim cmd As New SqliteCommand(Translate(_CommandText), _Connection.Sqlite)
-            If _Connection.Transaction IsNot Nothing Then cmd.Transaction = _Connection.Transaction.Sqlite
             For Each oValue As Object In Parameters.Values
                 ' GUID columns hold the braced upper-case text.
                 If TypeOf oValue Is Guid Then oValue = CType(oValue, Guid).ToString("B").ToUpperInvariant()
