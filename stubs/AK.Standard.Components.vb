@@ -127,7 +127,7 @@ Namespace Global.AK.Standard.Components
         End Sub
 
         Public Function ShowTaskDialog(ByVal Owner As IWin32Window, ByVal WindowTitle As String, ByVal MainInstruction As String, ByVal MainIcon As Microsoft.Samples.TaskDialogIcon, ByVal Content As String, ByVal Buttons As Microsoft.Samples.TaskDialogCommonButtons, ByVal ExpandedInfo As String, ByVal Width As Integer, ByVal Footer As String, ByVal FooterIcon As Microsoft.Samples.TaskDialogIcon) As DialogResult
-            Throw New NotImplementedException()
+            Return Global.AK.Standard.Controls.DevEx.frmMeldung.ZeigeTaskDialog(Owner, WindowTitle, MainInstruction, MainIcon, Content, Buttons, ExpandedInfo, Width, Footer, FooterIcon)
         End Function
 
     End Module
