@@ -216,10 +216,15 @@ Namespace Global.AK.Standard.Components
         End Sub
 
         ''' <summary>
-        ''' Hands the file to the desktop's opener (under Mono on Linux: xdg-open).
+        ''' Hands the file to the desktop's opener. On Linux that is xdg-open, given the path with "/"
+        ''' for "\": MONO_IOMAP maps it for the program's own file calls only.
         ''' </summary>
         Public Sub OpenDocument(ByVal FileName As String)
-            Process.Start(FileName)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start("xdg-open", """" & FileName.Replace("\", "/") & """")
+            Else
+                Process.Start(FileName)
+            End If
         End Sub
 
         Public Function ShowTaskDialog(ByVal Owner As IWin32Window, ByVal WindowTitle As String, ByVal MainInstruction As String, ByVal MainIcon As Microsoft.Samples.TaskDialogIcon, ByVal Content As String, ByVal Buttons As Microsoft.Samples.TaskDialogCommonButtons, ByVal ExpandedInfo As String, ByVal Width As Integer, ByVal Footer As String, ByVal FooterIcon As Microsoft.Samples.TaskDialogIcon) As DialogResult

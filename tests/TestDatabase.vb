@@ -20,7 +20,7 @@ Friend Module TestDatabase
     ''' A new SQLite file made by the statements.
     ''' </summary>
     Friend Function NewDatabase(ByVal SQL As String, Optional ByVal FileName As String = "quelle.mdb") As String
-        Dim sFolder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "MultiBaseCSDatenkonverter.Tests", Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(sFolder)
         Dim sFile As String = Path.Combine(sFolder, FileName)
         Query(sFile, SQL)
