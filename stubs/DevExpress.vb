@@ -4,16 +4,12 @@
 Namespace Global.DevExpress.XtraBars
 
     Public Enum BarItemLinkAlignment
-        [Default]
         Left
         Right
     End Enum
 
     Public Enum BarItemVisibility
         Always
-        Never
-        OnlyInCustomizing
-        OnlyInRuntime
     End Enum
 
     ''' <summary>An item of the ribbon or its status bar; in the status bar it shows as a label.</summary>
@@ -286,33 +282,19 @@ End Namespace
 Namespace Global.DevExpress.Utils
 
     Public Enum HorzAlignment
-        [Default]
-        Near
-        Center
         Far
     End Enum
 
     Public Enum Trimming
-        [Default]
-        None
-        Character
-        Word
         EllipsisCharacter
-        EllipsisWord
-        EllipsisPath
     End Enum
 
     Public Enum DefaultBoolean
-        [True]
         [False]
-        [Default]
     End Enum
 
     Public Enum GroupStyle
-        Inherited
         Light
-        Title
-        Card
     End Enum
 
 End Namespace
@@ -321,9 +303,7 @@ Namespace Global.DevExpress.Utils.Taskbar.Core
 
     Public Enum TaskbarButtonProgressMode
         NoProgress
-        Indeterminate
         Normal
-        [Error]
         Paused
     End Enum
 
@@ -332,26 +312,16 @@ End Namespace
 Namespace Global.DevExpress.XtraEditors.Controls
 
     Public Enum BorderStyles
-        [Default]
         NoBorder
-        Simple
-        Flat
-        HotFlat
-        UltraFlat
-        Style3D
-        Office2003
     End Enum
 
     Public Enum ButtonPredefines
         Combo
-        Ellipsis
-        Glyph
     End Enum
 
     Public Enum TextEditStyles
         Standard
         DisableTextEditor
-        HideTextEditor
     End Enum
 
     Public Class EditorButton
@@ -369,9 +339,6 @@ End Namespace
 Namespace Global.DevExpress.XtraEditors
 
     Public Enum LabelAutoSizeMode
-        [Default]
-        None
-        Horizontal
         Vertical
     End Enum
 
@@ -483,7 +450,6 @@ Namespace Global.DevExpress.XtraEditors
                     _HAlignment = value
                     Select Case value
                         Case Global.DevExpress.Utils.HorzAlignment.Far : _Label.TextAlign = ContentAlignment.MiddleRight
-                        Case Global.DevExpress.Utils.HorzAlignment.Center : _Label.TextAlign = ContentAlignment.MiddleCenter
                         Case Else : _Label.TextAlign = ContentAlignment.MiddleLeft
                     End Select
                 End Set
@@ -495,7 +461,7 @@ Namespace Global.DevExpress.XtraEditors
                 End Get
                 Set(value As Global.DevExpress.Utils.Trimming)
                     _Trimming = value
-                    _Label.AutoEllipsis = (value = Global.DevExpress.Utils.Trimming.EllipsisCharacter OrElse value = Global.DevExpress.Utils.Trimming.EllipsisWord OrElse value = Global.DevExpress.Utils.Trimming.EllipsisPath)
+                    _Label.AutoEllipsis = (value = Global.DevExpress.Utils.Trimming.EllipsisCharacter)
                 End Set
             End Property
 
@@ -606,8 +572,6 @@ End Namespace
 Namespace Global.DevExpress.XtraLayout
 
     Public Enum SizeConstraintsType
-        [Default]
-        SupportHorzAlignment
         Custom
     End Enum
 

@@ -4,13 +4,11 @@
 Namespace Global.Microsoft.Samples
 
     Public Enum TaskDialogIcon
-        None
         Information
         [Error]
     End Enum
 
     Public Enum TaskDialogCommonButtons
-        None
         Close
     End Enum
 
