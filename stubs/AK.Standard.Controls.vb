@@ -47,7 +47,6 @@ Namespace Global.AK.Standard.Controls.DevEx
         End Enum
 
         Public Enum eType
-            Text
             Dateiname
         End Enum
 
