@@ -369,7 +369,7 @@ Namespace Global.AK.Standard.Controls.DevEx
 
         Private Function Hoehe(label As Label, width As Integer) As Integer
             If label.Text = "" Then Return 0
-            Return TextRenderer.MeasureText(label.Text, label.Font, New Size(width, 0), TextFormatFlags.WordBreak).Height
+            Return label.GetPreferredSize(New Size(width, 0)).Height
         End Function
 
         ''' <summary>Places the parts top to bottom and sizes the dialog to fit them.</summary>
