@@ -56,7 +56,7 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         ''' Writes the event, with a new GUID when it has none; an event stored before under the same GUID is replaced.
         ''' </summary>
         Public Function Store() As Boolean
-            If GUID_Empty(GUID_Aufnahme) Then _GUID_Aufnahme = FormatGUID_Std(Guid.NewGuid.ToString)
+            _GUID_Aufnahme = GuidOderNeu(GUID_Aufnahme)
             ExecuteZiel(_App, "DELETE FROM tblAufnahmen WHERE GUID_Aufnahme = ?", GUID_Aufnahme)
             InsertZiel(_App, "tblAufnahmen", "GUID_Aufnahme", GUID_Aufnahme, "ID_Aufnahmetyp", ID_Aufnahmetyp,
                        "GUID_Ort", GuidWert(GUID_Ort), "GUID_Beobachter", GuidWert(GUID_Beobachter),

@@ -20,8 +20,7 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public Property Nachname As String
 
         Public Function Store(Optional ByVal b1 As Boolean = False, Optional ByVal b2 As Boolean = False) As Boolean
-            If GUID_Empty(GUID_Beobachter) Then GUID_Beobachter = Guid.NewGuid.ToString
-            GUID_Beobachter = FormatGUID_Std(GUID_Beobachter)
+            GUID_Beobachter = GuidOderNeu(GUID_Beobachter)
             InsertZiel(_App, "tblBeobachter", "GUID_Beobachter", GUID_Beobachter, "Beobachter", Beobachter, "Vorname", Vorname, "Nachname", Nachname)
             Return True
         End Function
@@ -44,8 +43,7 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public Property Bemerkung As String
 
         Public Function Store(Optional ByVal b1 As Boolean = False) As Boolean
-            If GUID_Empty(GUID_Herkunft) Then GUID_Herkunft = Guid.NewGuid.ToString
-            GUID_Herkunft = FormatGUID_Std(GUID_Herkunft)
+            GUID_Herkunft = GuidOderNeu(GUID_Herkunft)
             InsertZiel(_App, "tblHerkunft", "GUID_Herkunft", GUID_Herkunft, "Herkunft", Herkunft, "Kontakt", Kontakt,
                        "Erfassungstyp", Erfassungstyp, "Bemerkung", Bemerkung)
             Return True
@@ -65,8 +63,7 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         Public Property Sammlung As String
 
         Public Function Store(Optional ByVal b1 As Boolean = False) As Boolean
-            If GUID_Empty(GUID_Sammlung) Then GUID_Sammlung = Guid.NewGuid.ToString
-            GUID_Sammlung = FormatGUID_Std(GUID_Sammlung)
+            GUID_Sammlung = GuidOderNeu(GUID_Sammlung)
             InsertZiel(_App, "tblSammlung", "GUID_Sammlung", GUID_Sammlung, "Sammlung", Sammlung)
             Return True
         End Function

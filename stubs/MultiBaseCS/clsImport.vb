@@ -307,6 +307,14 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         End Function
 
         ''' <summary>
+        ''' The GUID in the braced upper-case form, or a new one for an empty GUID.
+        ''' </summary>
+        Friend Function GuidOderNeu(ByVal sGUID As String) As String
+            If GUID_Empty(sGUID) Then sGUID = Guid.NewGuid.ToString
+            Return FormatGUID_Std(sGUID)
+        End Function
+
+        ''' <summary>
         ''' Appends Text to Liste with Trenner between; empty text adds nothing.
         ''' </summary>
         Friend Function Anhaengen(ByVal Liste As String, ByVal Text As String, ByVal Trenner As String) As String
