@@ -197,6 +197,7 @@ Public Class frmMain
             .ButtonIsEnabled(eMenu.cCheckDataBase) = Not _InProgress
             .ButtonIsEnabled(eMenu.cCheckData) = Not _InProgress
             .ButtonIsEnabled(eMenu.cCreateGUID) = Not _InProgress
+            .ButtonIsEnabled(eMenu.cCreateID_Daten) = Not _InProgress
             .ButtonIsEnabled(eMenu.cCreateBeobachter) = Not _InProgress
             .ButtonIsEnabled(eMenu.cCreateHerkunft) = Not _InProgress
             .ButtonIsEnabled(eMenu.cPrepareData) = Not _InProgress
@@ -442,8 +443,8 @@ Public Class frmMain
 
     ''' <summary>
     ''' Single error boundary for all commands. Steps wrap their exceptions with a step-specific
-    ''' message, which ShowErrorMessage shows with the inner causes. The Finally unlocks the form in
-    ''' every case.
+    ''' message, which ShowErrorMessage shows with the inner causes. An exception unlocks the form; a
+    ''' cancel click answered No leaves the running step locked.
     ''' </summary>
     Private Sub Menu_Clicked(ByVal sender As Object, ByVal e As EventArgs)
 
@@ -469,11 +470,11 @@ Public Class frmMain
 
         Catch ex As Exception
 
+            _InProgress = False
             ShowErrorMessage(ex, "")
 
         Finally
 
-            _InProgress = False
             LockControls()
 
         End Try

@@ -185,10 +185,11 @@ Namespace Global.AK.Standard.Components
 
         ''' <summary>
         ''' The date literal of the connection's SQL for a date text: the text that the SQLite files
-        ''' hold, 'yyyy-MM-dd HH:mm:ss'.
+        ''' hold, 'yyyy-MM-dd' for a date without a time, else 'yyyy-MM-dd HH:mm:ss'.
         ''' </summary>
         Public Function FormatDate(ByVal sDate As String, ByVal Cnn As OleDbConnection) As String
-            Return "'" & CDate(sDate).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
+            Dim datDate As Date = CDate(sDate)
+            Return "'" & datDate.ToString(If(datDate.TimeOfDay = TimeSpan.Zero, "yyyy-MM-dd", "yyyy-MM-dd HH:mm:ss"), Globalization.CultureInfo.InvariantCulture) & "'"
         End Function
 
         ''' <summary>

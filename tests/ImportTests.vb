@@ -1,6 +1,7 @@
 ''' <summary>
 ''' "Bulk-Import starten": clsImport.BulkImport and ImportAufnahmen into a target, with the
 ''' transaction box ticked, as frmMain.BulkImport runs them.
+''' clsImport.Import, which the window does not reach, as a caller runs it.
 ''' </summary>
 Public Class ImportTests
 
@@ -42,6 +43,25 @@ Public Class ImportTests
         Assert.Equal(1L, Query(sZiel, "SELECT COUNT(*) FROM tblBeobachter"))
         Assert.Equal(1L, Query(sZiel, "SELECT COUNT(*) FROM tblImport i, tblDaten d WHERE i.Flag_Commit <> 0 AND d.GUID_Import = i.GUID_Import AND d.ID_Daten = 1"))
         Assert.Equal(1L, Query(sZiel, "SELECT COUNT(*) FROM tblImport"))
+    End Sub
+
+    <Fact>
+    Public Sub ImportStoresEachNewObservationWithItsObserverOriginPointCountAndDetail()
+        Dim oApp = NewApp()
+        Dim sZiel As String = oApp.Database.OLEDBConnection.DataSource
+        ' The second row repeats the first GUID_Daten, the third has no species.
+        Dim sQuelle As String = NewDatabase("CREATE TABLE tblDaten (GUID_Daten TEXT, ID_Art INT, ID_Art_Negativnachweis INT, Beobachter TEXT, Herkunft TEXT, xWGS84 DOUBLE, yWGS84 DOUBLE, Anzahl_min INT, Benutzer_Wasser_Temp TEXT);" &
+            "INSERT INTO tblDaten VALUES ('a0000000-0000-0000-0000-000000000001', 10, 0, 'Meier', 'Kartierung', 8.5, 50.1, 3, '12'), " &
+            "('a0000000-0000-0000-0000-000000000001', 11, 0, 'Schulz', NULL, 0, 0, NULL, NULL), ('a0000000-0000-0000-0000-000000000002', 0, 0, 'Schulz', NULL, 0, 0, NULL, NULL);")
+        oApp.Database.BeginTransaction()
+
+        Assert.Equal(eImportResult.Erfolgreich, New clsImport(oApp).Import(Connect(sQuelle), Liste, ""))
+        oApp.Database.CommitTransaction()
+
+        Assert.Equal("{A0000000-0000-0000-0000-000000000001}|10|Meier|Kartierung|8.5|50.1|3", Query(sZiel, "SELECT group_concat(d.GUID_Daten || '|' || ID_Art || '|' || b.Beobachter || '|' || h.Herkunft || '|' || " &
+                     "xWGS84 || '|' || yWGS84 || '|' || AnzahlMin) FROM tblDaten d LEFT JOIN tblBeobachter b ON d.GUID_Beobachter = b.GUID_Beobachter LEFT JOIN tblHerkunft h ON d.GUID_Herkunft = h.GUID_Herkunft"))
+        Assert.Equal("{A0000000-0000-0000-0000-000000000001}:Wasser Temp:12", Query(sZiel, "SELECT group_concat(GUID_Daten || ':' || Bezeichnung || ':' || Wert) FROM tblDatenDetails"))
+        Assert.Equal(1L, Query(sZiel, "SELECT COUNT(*) FROM tblImport i, tblDaten d WHERE i.Flag_Commit <> 0 AND d.GUID_Import = i.GUID_Import"))
     End Sub
 
     <Fact>

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' "Daten aufbereiten", "GUID_Daten anlegen", "ID_Daten anlegen" and "SQL-Datei ausführen":
-''' clsTransformData on a source file, as frmMain runs them.
+''' clsTransformData on a source file, as frmMain runs them; SetGUID_Group as a caller runs it.
 ''' </summary>
 Public Class TransformDataTests
 
@@ -49,6 +49,19 @@ Public Class TransformDataTests
         Assert.Equal(eImportResult.Erfolgreich, New clsTransformData().Create_ID_Daten(Connect(sFile), ""))
 
         Assert.Equal("1,2", Query(sFile, "SELECT group_concat(ID_Daten) FROM (SELECT ID_Daten FROM tblDaten ORDER BY ID_Daten)"))
+    End Sub
+
+    <Fact>
+    Public Sub SetGUIDGroupGroupsByPlaceAndDateThenMonthThenYear()
+        Dim sFile As String = NewDatabase("CREATE TABLE tblDaten (ReferenzNr TEXT, GUID_Ort TEXT, Datum DATETIME, Monat INT, Jahr INT, GUID_Group TEXT);" &
+            "INSERT INTO tblDaten VALUES ('a', '{C1}', '2020-05-13', 5, 2020, NULL), ('b', '{C1}', '2020-05-13', 5, 2020, NULL), ('c', '{C1}', '2020-05-14', 5, 2020, NULL), " &
+            "('d', '{C1}', NULL, 6, 2020, NULL), ('e', '{C1}', NULL, 6, 2020, NULL), ('f', '{C2}', NULL, NULL, 2021, NULL), ('g', NULL, '2020-05-13', 5, 2020, NULL), " &
+            "('h', '{C3}', '2020-05-13 10:00:00', 5, 2020, NULL), ('i', '{C3}', '2020-05-13 10:00:00', 5, 2020, NULL), ('j', '{C3}', '2020-05-13 11:00:00', 5, 2020, NULL);")
+
+        Assert.Equal(eImportResult.Erfolgreich, New clsTransformData().SetGUID_Group(Connect(sFile), NewApp(), "", "tblDaten"))
+
+        Assert.Equal("ab c de f hi j", Query(sFile, "SELECT group_concat(r, ' ') FROM (SELECT group_concat(ReferenzNr, '') r FROM (SELECT * FROM tblDaten ORDER BY ReferenzNr) " &
+                                                  "WHERE GUID_Group LIKE " & GuidForm & " GROUP BY GUID_Group ORDER BY r)"))
     End Sub
 
     ''' <summary>

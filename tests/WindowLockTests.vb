@@ -1,0 +1,52 @@
+''' <summary>
+''' The window's lock while "Bulk-Import starten" runs, clicked as a user clicks the ribbon.
+''' </summary>
+Public Class WindowLockTests
+
+    Private Shared Function Schalter(ByVal oControl As Control, ByVal sName As String) As Button
+        For Each oKind As Control In oControl.Controls
+            Dim oSchalter As Button = If(oKind.AccessibleName = sName, TryCast(oKind, Button), Schalter(oKind, sName))
+            If oSchalter IsNot Nothing Then Return oSchalter
+        Next
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub CancelAnsweredNoLeavesTheRunningImportLockedUntilItEnds()
+        Dim sZiel As String = NewApp().Database.OLEDBConnection.DataSource
+        Dim sQuelle As String = NewDatabase("CREATE TABLE tblDaten (ID_Daten INT, GUID_Daten TEXT, ID_Art INT, Beobachter TEXT, X INT, Y INT, EPSG INT);" &
+            "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 2000) " &
+            "INSERT INTO tblDaten SELECT i, printf('{A0000000-0000-0000-0000-%012d}', i), 10, 'Meier', 3477733, 5553735, 31467 FROM n;")
+        Dim aGesperrt As New List(Of Boolean)
+        Using frm As New frmMain
+            frm.Show()
+            frm.cboProzedur.SelectedIndex = 0
+            frm.txtQuelle.Value = sQuelle
+            frm.txtZiel.Value = sZiel
+            frm.chkUseTransaction.Checked = True
+            Dim btnAbbrechen As Button = Schalter(frm, "Aktion abbrechen")
+            Dim btnIDDaten As Button = Schalter(frm, "ID_Daten anlegen")
+            ' Answers each dialog by closing it: the question with No, the final message with OK.
+            Dim tMeldung As New Timer With {.Interval = 100}
+            AddHandler tMeldung.Tick, Sub() Application.OpenForms.OfType(Of Form).Where(Function(f) f IsNot frm).ToList.ForEach(Sub(f) f.Close())
+            ' Clicks "Aktion abbrechen" once while the import runs, then notes whether the window is still locked.
+            Dim tBenutzer As New Timer With {.Interval = 50}
+            AddHandler tBenutzer.Tick, Sub()
+                                           If aGesperrt.Count > 0 OrElse Not btnAbbrechen.Enabled Then Return
+                                           btnAbbrechen.PerformClick()
+                                           aGesperrt.Add(btnAbbrechen.Enabled AndAlso Not btnIDDaten.Enabled AndAlso Not frm.txtQuelle.Enabled)
+                                       End Sub
+            tMeldung.Start()
+            tBenutzer.Start()
+
+            Schalter(frm, "Bulk-Import starten").PerformClick()
+            tBenutzer.Stop()
+            tMeldung.Stop()
+
+            Assert.Equal({True}, aGesperrt)
+            Assert.True(btnIDDaten.Enabled AndAlso Not btnAbbrechen.Enabled)
+        End Using
+        Assert.Equal(2000L, Query(sZiel, "SELECT COUNT(*) FROM tblDaten"))
+    End Sub
+
+End Class
