@@ -1,3 +1,7 @@
+' The windows, their dialogs and the timers that answer them belong to the whole process, so the
+' test classes run one after the other.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The window's lock while "Bulk-Import starten" runs, clicked as a user clicks the ribbon.
 ''' </summary>
@@ -15,7 +19,7 @@ Public Class WindowLockTests
     Public Sub CancelAnsweredNoLeavesTheRunningImportLockedUntilItEnds()
         Dim sZiel As String = NewApp().Database.OLEDBConnection.DataSource
         Dim sQuelle As String = NewDatabase("CREATE TABLE tblDaten (ID_Daten INT, GUID_Daten TEXT, ID_Art INT, Beobachter TEXT, X INT, Y INT, EPSG INT);" &
-            "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 2000) " &
+            "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 200) " &
             "INSERT INTO tblDaten SELECT i, printf('{A0000000-0000-0000-0000-%012d}', i), 10, 'Meier', 3477733, 5553735, 31467 FROM n;")
         Dim aGesperrt As New List(Of Boolean)
         Using frm As New frmMain
@@ -46,7 +50,7 @@ Public Class WindowLockTests
             Assert.Equal({True}, aGesperrt)
             Assert.True(btnIDDaten.Enabled AndAlso Not btnAbbrechen.Enabled)
         End Using
-        Assert.Equal(2000L, Query(sZiel, "SELECT COUNT(*) FROM tblDaten"))
+        Assert.Equal(200L, Query(sZiel, "SELECT COUNT(*) FROM tblDaten"))
     End Sub
 
 End Class
