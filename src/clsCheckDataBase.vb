@@ -241,10 +241,9 @@ Public Class clsCheckDataBase
 
             ' Prüfen ob Tabelle schon besteht
             If Not _Acc.ExistTable(qCnn, qTable.TableName, Nothing, False) Then
-                ' CreateTable gets a literal "" rather than sErrorMsg, so on this Fehler sErrorMsg
-                ' still holds whatever the caller passed in. The table exists before the field
-                ' loop, so ExistField always checks an existing table.
-                If Not clsFunctions.CreateTable(qTable, qCnn, Nothing, 0, "") Then Return eImportResult.Fehler
+                ' On this Fehler sErrorMsg holds the reason that CreateTable gives. The table exists
+                ' before the field loop, so ExistField always checks an existing table.
+                If Not clsFunctions.CreateTable(qTable, qCnn, Nothing, 0, sErrorMsg) Then Return eImportResult.Fehler
             End If
 
             ' Column first, then index, field by field, as in CheckDataBase.

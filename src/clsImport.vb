@@ -253,9 +253,9 @@ Public Class clsImport
                         qObj.ID_Kategorie = NZ(qRow.Item("ID_Kategorie"), 0)
                     End If
                     qObj.ID_Art = NZ(qRow.Item("ID_Art"), 0)
-                    ' Unlike ID_Kategorie, this column is read without checking qFields, so the
-                    ' source table must contain it.
-                    qObj.ID_Art_Negativnachweis = NZ(qRow.Item("ID_Art_Negativnachweis"), 0)
+                    If qFields.Contains("ID_Art_Negativnachweis".ToLower) Then
+                        qObj.ID_Art_Negativnachweis = NZ(qRow.Item("ID_Art_Negativnachweis"), 0)
+                    End If
                     qObj.Flag_LastImport = True
                     ' Rows without a species are not stored and get none of the values below.
                     If qObj.ID_Art = 0 Then
@@ -709,7 +709,7 @@ Public Class clsImport
                             qObj.ID_GenauigkeitDatum = NZ(qRow.Item("ID_GenauigkeitDatum"), 0)
                         End If
                         If qFields.Contains("ID_Verwendung".ToLower) Then
-                            qObj.ID_Verhalten = NZ(qRow.Item("ID_Verwendung"), 0)
+                            qObj.ID_Verwendung = NZ(qRow.Item("ID_Verwendung"), 0)
                         End If
 
                         ' A failed store ends the import: the transaction is rolled back and the
@@ -1458,9 +1458,9 @@ Public Class clsImport
             Return eImportResult.Fehler
 
         Finally
-            ' Flushing in Finally hands over rows buffered since the last page on every exit,
-            ' including cancel, error and early return.
-            If qObj IsNot Nothing Then qObj.Flush()
+            ' Every page is flushed before the import record is committed, so rows still buffered
+            ' on a cancel, error or early return are not handed over.
+            If qObj IsNot Nothing AndAlso qImportNachweis.Flag_Commit Then qObj.Flush()
             If Not qCnn Is Nothing Then qCnn.Close()
             RaiseEvent StartProgress(0, nCount, "")
         End Try

@@ -4,6 +4,7 @@ Public Class clsMemoGroupBuilder
 
     Public Sub AddGroup(sGruppe As String)
         If sGruppe.Trim = "" Then Exit Sub
+        sGruppe = sGruppe.Trim
         For Each oSBMT In oSB
             ' The first spelling added stays as the tag.
             If oSBMT.oTag.ToLower = sGruppe.ToLower Then

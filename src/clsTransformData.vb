@@ -1105,9 +1105,10 @@ Public Class clsTransformData
             Application.DoEvents()
             If CancelImport Then Return eImportResult.Benutzerabbruch
 
-            ' This call runs inside the Try, so its exceptions are wrapped by the message below.
+            ' This call runs inside the Try, so its exceptions are wrapped by the message below; its
+            ' result, such as a cancel, is returned.
             If bCreateAufnahme Then
-                Create_GUID_Group(qCnn,
+                Return Create_GUID_Group(qCnn,
                                             oApp,
                                             sErrorMsg,
                                             sTableName)
@@ -1472,8 +1473,8 @@ Public Class clsTransformData
 
         ' Rows with NULL or empty ReferenzNr are not selected and get no GUID_Daten, because "<>
         ' ''" is not true for NULL.
-        Dim SQLSelect As String = "SELECT ReferenzNr FROM " & sTableName & " WHERE GUID_Daten IS NULL AND ReferenzNr <> ''"
         If sTableName = "" Then sTableName = "tblDaten"
+        Dim SQLSelect As String = "SELECT ReferenzNr FROM " & sTableName & " WHERE GUID_Daten IS NULL AND ReferenzNr <> ''"
 
         Dim dsDaten As DataSet = _Acc.GetDataSet(qCnn, SQLSelect)
         Dim nLen As Integer = dsDaten.Tables(0).Rows.Count
@@ -1587,12 +1588,12 @@ Public Class clsTransformData
         Dim dsDaten As DataSet = Nothing
         Dim nLen As Integer
         Dim nCount As Integer
-        ' IDs are numbered from 1 on every call, in the order the SELECT returns rows, without
-        ' regard to ID_Daten values already present. Example: three unnumbered rows get 1, 2 and
-        ' 3.
+        ' IDs go on from the highest ID_Daten already present, in the order the SELECT returns
+        ' rows. Example: with rows numbered up to 2, three unnumbered rows get 3, 4 and 5.
         Dim nID As Integer = 0
 
         Try
+            nID = CInt(NZ(_Acc.DMax(qCnn, "ID_Daten", "tblDaten", ""), 0))
             dsDaten = _Acc.GetDataSet(qCnn, SQLSelect)
             nLen = dsDaten.Tables(0).Rows.Count
 
@@ -1773,15 +1774,16 @@ Public Class clsTransformData
                     line = line.Replace(";GO ", ";GO;")
 
                     ' The end checks run in this order on the same line, and ToUpper makes them
-                    ' ignore case. Example: "DELETE FROM t;GO" loses "GO" here and the leftover
+                    ' ignore case. A GO counts only after ";" or a space, so "DELETE FROM tblCargo"
+                    ' keeps its name. Example: "DELETE FROM t;GO" loses "GO" here and the leftover
                     ' ";" at the last check, giving "DELETE FROM t". Example: "UPDATE t SET a = 1
                     ' GO;" is first rewritten to "UPDATE t SET a = 1;GO;", then cut by the "GO;"
                     ' check and by the ";" check.
-                    If line.ToUpper.EndsWith("GO") Then
+                    If line.ToUpper.EndsWith(";GO") OrElse line.ToUpper.EndsWith(" GO") Then
                         line = line.Substring(0, line.Length - 2)
                     End If
 
-                    If line.ToUpper.EndsWith("GO;") Then
+                    If line.ToUpper.EndsWith(";GO;") OrElse line.ToUpper.EndsWith(" GO;") Then
                         line = line.Substring(0, line.Length - 3)
                     End If
 
@@ -2111,8 +2113,8 @@ Public Class clsTransformData
             ' There are three passes of falling precision. The first groups by place and exact
             ' date. The second groups by place, month and year for rows without a date. The third
             ' groups by place and year for rows with neither a date nor a month. Each pass selects
-            ' only rows without GUID_Group, so a row grouped by an earlier pass is not selected
-            ' again.
+            ' only rows without GUID_Group and updates only rows of its own kind, so a row grouped
+            ' by an earlier pass keeps its group.
             SQLSelect = "SELECT DISTINCT GUID_Ort, Datum " & _
                          "FROM tblDaten " & _
                          "WHERE NOT Datum IS NULL AND GUID_Group IS NULL"
@@ -2177,7 +2179,7 @@ Public Class clsTransformData
 
                     ExecuteWithParameters(qCnn, "UPDATE tblDaten SET " &
                                         "GUID_Group = " & FormatGUID(sGUID, eDBMS.OLEDB) & " " &
-                                        "WHERE " &
+                                        "WHERE Datum IS NULL AND " &
                                             " GUID_Ort = ? AND " &
                                             " Monat = " & nMonat & " AND " &
                                             " Jahr = " & nJahr & "",
@@ -2199,10 +2201,9 @@ Public Class clsTransformData
             '-----------------------------------------------------------------------------------------------------
             SQLSelect = "SELECT DISTINCT GUID_Ort, Jahr " &
                         "FROM tblDaten " &
-                        "WHERE Datum IS NULL AND GUID_Group IS NULL AND Monat IS NULL AND Jahr > 0"
-            ' A row with Monat 0 and no date matches neither the second pass, which needs Monat >
-            ' 0, nor this one, which needs Monat IS NULL. A row with no date and no Jahr above 0
-            ' gets no group at all.
+                        "WHERE Datum IS NULL AND GUID_Group IS NULL AND (Monat IS NULL OR Monat = 0) AND Jahr > 0"
+            ' A row with Monat 0 or no Monat and no date is grouped here. A row with no date and no
+            ' Jahr above 0 gets no group at all.
             dsDaten = _Acc.GetDataSet(qCnn, SQLSelect)
             nLen = dsDaten.Tables(0).Rows.Count
 
@@ -2218,7 +2219,7 @@ Public Class clsTransformData
 
                     ExecuteWithParameters(qCnn, "UPDATE tblDaten SET " &
                                         "GUID_Group = " & FormatGUID(sGUID, eDBMS.OLEDB) & " " &
-                                        "WHERE " &
+                                        "WHERE Datum IS NULL AND (Monat IS NULL OR Monat = 0) AND " &
                                             " GUID_Ort = ? AND " &
                                             " Jahr = " & nJahr & "",
                                         .Item("GUID_Ort"))

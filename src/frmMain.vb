@@ -125,6 +125,10 @@ Public Class frmMain
         End If
 
         _qOLECnn = ConnectDatabase(sQuelle)
+        If _qOLECnn Is Nothing Then
+            clsTaskDialog.ZeigeMeldung(Nothing, "Ungültige Quell-Datenbank", "Bitte geben Sie eine gültige Quell-Datenbank an!", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
+            Exit Function
+        End If
 
         _App.Database.ConnectDataBase(sZiel, False, True, "")
         ' Runs only after the target connection is open.
@@ -142,12 +146,13 @@ Public Class frmMain
 
     ''' <summary>
     ''' Every access is null-conditional, so this can run from a Finally even when SetConnection
-    ''' stopped early or _App was never created. The commit comes before the connections are closed.
+    ''' stopped early or _App was never created. A transaction that the step has not ended itself,
+    ''' after an error or a cancel, is rolled back before the connections are closed.
     ''' </summary>
     Private Sub CloseConnection(bTransaction As Boolean)
 
-        If bTransaction Then
-            _App?.Database?.CommitTransaction()
+        If bTransaction AndAlso _App?.Database?.OLEDBTransaction IsNot Nothing Then
+            _App.Database.RollbackTransaction()
         End If
 
         _App?.Database?.OLEDBConnection?.Close()
@@ -672,6 +677,8 @@ Public Class frmMain
 
         End With
 
+        MyFileDialog.Dispose()
+
     End Sub
 
     Private Sub txtZiel_ButtonClick(ByVal Sender As Object) Handles txtZiel.ButtonClick
@@ -711,6 +718,8 @@ Public Class frmMain
 
         End With
 
+        MyFileDialog.Dispose()
+
     End Sub
 
     Private Sub txtSQLFile_ButtonClick(Sender As Object) Handles txtSQLFile.ButtonClick
@@ -748,6 +757,8 @@ Public Class frmMain
             End If
 
         End With
+
+        MyFileDialog.Dispose()
 
     End Sub
 
@@ -1177,6 +1188,7 @@ Public Class frmMain
                 Case eImportResult.Benutzerabbruch
 
                 Case eImportResult.Erfolgreich
+                    _App.Database.CommitTransaction()
                     clsTaskDialog.ZeigeMeldung(Nothing, "Beobachter erstellt", "Die Erstellung der Beobachter wurde erfolgreich abgeschlossen.", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
                 Case eImportResult.Fehler
                     clsTaskDialog.ZeigeMeldung(Nothing, "Erstellung der Beobachter abgebrochen", "Die Erstellung der Beobachter wurde durch einen Fehler abgebrochen." & vbNewLine & vbNewLine & sErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
@@ -1245,6 +1257,7 @@ Public Class frmMain
                 Case eImportResult.Benutzerabbruch
 
                 Case eImportResult.Erfolgreich
+                    _App.Database.CommitTransaction()
                     clsTaskDialog.ZeigeMeldung(Nothing, "Herkunft erstellt", "Die Erstellung der Herkunft wurde erfolgreich abgeschlossen.", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
                 Case eImportResult.Fehler
                     clsTaskDialog.ZeigeMeldung(Nothing, "Erstellung der Herkunft abgebrochen", "Die Erstellung der Herkunft wurde durch einen Fehler abgebrochen." & vbNewLine & vbNewLine & sErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
@@ -1309,6 +1322,7 @@ Public Class frmMain
                 Case eImportResult.Benutzerabbruch
 
                 Case eImportResult.Erfolgreich
+                    _App.Database.CommitTransaction()
                     clsTaskDialog.ZeigeMeldung(Nothing, "Orte erstellt", "Die Erstellung der Orte wurde erfolgreich abgeschlossen.", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
                 Case eImportResult.Fehler
                     clsTaskDialog.ZeigeMeldung(Nothing, "Erstellung der Orte abgebrochen", "Die Erstellung der Orte wurde durch einen Fehler abgebrochen." & vbNewLine & vbNewLine & sErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
@@ -1564,6 +1578,10 @@ Public Class frmMain
                 ' caller of the outer exception and ends at the deepest frame of the innermost
                 ' one.
                 For i = aryCall.GetUpperBound(0) To aryCall.GetLowerBound(0) Step -1
+
+                    ' Lines without a "(" after the first character, such as an empty trace or a
+                    ' separator line, name no function and are left out.
+                    If aryCall(i).IndexOf("(") < 1 Then Continue For
 
                     ' Each call-list line loses its first character and everything from "(" on,
                     ' then the German "bei " prefix; for example "   bei Ns.Cls.Run(String s)"

@@ -49,17 +49,17 @@ Public Class ImportTests
     Public Sub ImportStoresEachNewObservationWithItsObserverOriginPointCountAndDetail()
         Dim oApp = NewApp()
         Dim sZiel As String = oApp.Database.OLEDBConnection.DataSource
-        ' The second row repeats the first GUID_Daten, the third has no species.
-        Dim sQuelle As String = NewDatabase("CREATE TABLE tblDaten (GUID_Daten TEXT, ID_Art INT, ID_Art_Negativnachweis INT, Beobachter TEXT, Herkunft TEXT, xWGS84 DOUBLE, yWGS84 DOUBLE, Anzahl_min INT, Benutzer_Wasser_Temp TEXT);" &
-            "INSERT INTO tblDaten VALUES ('a0000000-0000-0000-0000-000000000001', 10, 0, 'Meier', 'Kartierung', 8.5, 50.1, 3, '12'), " &
+        ' The second row repeats the first GUID_Daten, the third has no species; there is no ID_Art_Negativnachweis column.
+        Dim sQuelle As String = NewDatabase("CREATE TABLE tblDaten (GUID_Daten TEXT, ID_Art INT, ID_Verwendung INT, Beobachter TEXT, Herkunft TEXT, xWGS84 DOUBLE, yWGS84 DOUBLE, Anzahl_min INT, Benutzer_Wasser_Temp TEXT);" &
+            "INSERT INTO tblDaten VALUES ('a0000000-0000-0000-0000-000000000001', 10, 7, 'Meier', 'Kartierung', 8.5, 50.1, 3, '12'), " &
             "('a0000000-0000-0000-0000-000000000001', 11, 0, 'Schulz', NULL, 0, 0, NULL, NULL), ('a0000000-0000-0000-0000-000000000002', 0, 0, 'Schulz', NULL, 0, 0, NULL, NULL);")
         oApp.Database.BeginTransaction()
 
         Assert.Equal(eImportResult.Erfolgreich, New clsImport(oApp).Import(Connect(sQuelle), Liste, ""))
         oApp.Database.CommitTransaction()
 
-        Assert.Equal("{A0000000-0000-0000-0000-000000000001}|10|Meier|Kartierung|8.5|50.1|3", Query(sZiel, "SELECT group_concat(d.GUID_Daten || '|' || ID_Art || '|' || b.Beobachter || '|' || h.Herkunft || '|' || " &
-                     "xWGS84 || '|' || yWGS84 || '|' || AnzahlMin) FROM tblDaten d LEFT JOIN tblBeobachter b ON d.GUID_Beobachter = b.GUID_Beobachter LEFT JOIN tblHerkunft h ON d.GUID_Herkunft = h.GUID_Herkunft"))
+        Assert.Equal("{A0000000-0000-0000-0000-000000000001}|10|Meier|Kartierung|8.5|50.1|3|7|0", Query(sZiel, "SELECT group_concat(d.GUID_Daten || '|' || ID_Art || '|' || b.Beobachter || '|' || h.Herkunft || '|' || " &
+                     "xWGS84 || '|' || yWGS84 || '|' || AnzahlMin || '|' || ID_Verwendung || '|' || ID_Verhalten) FROM tblDaten d LEFT JOIN tblBeobachter b ON d.GUID_Beobachter = b.GUID_Beobachter LEFT JOIN tblHerkunft h ON d.GUID_Herkunft = h.GUID_Herkunft"))
         Assert.Equal("{A0000000-0000-0000-0000-000000000001}:Wasser Temp:12", Query(sZiel, "SELECT group_concat(GUID_Daten || ':' || Bezeichnung || ':' || Wert) FROM tblDatenDetails"))
         Assert.Equal(1L, Query(sZiel, "SELECT COUNT(*) FROM tblImport i, tblDaten d WHERE i.Flag_Commit <> 0 AND d.GUID_Import = i.GUID_Import"))
     End Sub
@@ -128,6 +128,10 @@ Public Class ImportTests
         Assert.Equal(eImportResult.Benutzerabbruch, Import(oApp, sQuelle, oImport))
 
         Assert.Equal(0L, Query(sZiel, "SELECT (SELECT COUNT(*) FROM tblDaten) + (SELECT COUNT(*) FROM tblImport) + (SELECT COUNT(*) FROM tblBeobachter)"))
+        ' Without a transaction the row buffered before the cancel is not written either.
+        oImport.CancelImport = False
+        Assert.Equal(eImportResult.Benutzerabbruch, oImport.BulkImport(Connect(sQuelle), Liste, ""))
+        Assert.Equal(0L, Query(sZiel, "SELECT COUNT(*) FROM tblDaten"))
     End Sub
 
 End Class

@@ -3,7 +3,8 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The window's lock while "Bulk-Import starten" runs, clicked as a user clicks the ribbon.
+''' The window's lock while "Bulk-Import starten" runs, and the target transaction of "Orte anlegen",
+''' clicked as a user clicks the ribbon.
 ''' </summary>
 Public Class WindowLockTests
 
@@ -51,6 +52,33 @@ Public Class WindowLockTests
             Assert.True(btnIDDaten.Enabled AndAlso Not btnAbbrechen.Enabled)
         End Using
         Assert.Equal(200L, Query(sZiel, "SELECT COUNT(*) FROM tblDaten"))
+    End Sub
+
+    <Fact>
+    Public Sub OrteAnlegenRollsBackAFailedRunAndCommitsASuccessfulOne()
+        Dim sZiel As String = NewApp().Database.OLEDBConnection.DataSource
+        Query(sZiel, "INSERT INTO tblGeometrie VALUES ('{C1}', 8.5, 50.1);")
+        Dim sSpalten As String = "CREATE TABLE tblDaten (Ortsbezeichnung TEXT, X INT, Y INT, Toleranz TEXT, GUID_Ort TEXT"
+        Dim sEinfuegen As String = "); INSERT INTO tblDaten (Ortsbezeichnung, X, Y) VALUES ('Nidda', 3477733, 5553735);"
+        Using frm As New frmMain
+            frm.Show()
+            frm.cboProzedur.SelectedIndex = 0
+            frm.txtZiel.Value = sZiel
+            frm.chkUseTransaction.Checked = True
+            Dim tMeldung As New Timer With {.Interval = 100}
+            AddHandler tMeldung.Tick, Sub() Application.OpenForms.OfType(Of Form).Where(Function(f) f IsNot frm).ToList.ForEach(Sub(f) f.Close())
+            tMeldung.Start()
+
+            ' Without the sampling columns the step fails after it has cleared tblGeometrie.
+            frm.txtQuelle.Value = NewDatabase(sSpalten & sEinfuegen)
+            Schalter(frm, "Orte anlegen").PerformClick()
+            Assert.Equal("{C1}", Query(sZiel, "SELECT group_concat(GUID_Ort) FROM tblGeometrie"))
+
+            frm.txtQuelle.Value = NewDatabase(sSpalten & ", G_PROBESTELLEN_ID TEXT, G_PROBESTELLEN_LAENGE INT, G_PROBESTELLEN_BREITE INT, G_ABSCHNITT TEXT, G_GEWASESSERTYP TEXT" & sEinfuegen)
+            Schalter(frm, "Orte anlegen").PerformClick()
+            tMeldung.Stop()
+        End Using
+        Assert.Equal(1L, Query(sZiel, "SELECT COUNT(*) FROM tblOrte o, tblGeometrie g WHERE o.GUID_Ort = g.GUID_Ort AND o.Ortsbezeichnung = 'Nidda'"))
     End Sub
 
 End Class
