@@ -59,7 +59,7 @@ Public Class clsCheckData
             ' This total is the base for every "without valid ..." line, which reports total minus
             ' the matching count.
             nCountTotal = _Acc.DCount(qCnn, "*", sTablename, "", 0, Nothing, True)
-            sMessage = CType("Anzahl Beobachtungen", String).PadRight(55) & vbTab &
+            sMessage = "Anzahl Beobachtungen".PadRight(55) & vbTab &
                    NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountTotal)
 
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -70,43 +70,43 @@ Public Class clsCheckData
             ' Each category line counts one ID_Kategorie value from 1 to 7. Rows with other values
             ' appear only in the difference line below.
             nCountKategorie = _Acc.DCount(qCnn, "*", sTablename, "ID_Kategorie = 1", 0, Nothing, True)
-            sMessage = CType("Anzahl Beobachtungen (Amphibien)", String).PadRight(55) & vbTab &
+            sMessage = "Anzahl Beobachtungen (Amphibien)".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountKategorie)
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Anzahl Beobachtungen (Fische) wird ermittelt...")
             nCountKategorie = _Acc.DCount(qCnn, "*", sTablename, "ID_Kategorie = 2", 0, Nothing, True)
-            sMessage = CType("Anzahl Beobachtungen (Fische)", String).PadRight(55) & vbTab &
+            sMessage = "Anzahl Beobachtungen (Fische)".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountKategorie)
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Anzahl Beobachtungen (Säugetiere) wird ermittelt...")
             nCountKategorie = _Acc.DCount(qCnn, "*", sTablename, "ID_Kategorie = 3", 0, Nothing, True)
-            sMessage = CType("Anzahl Beobachtungen (Säugetiere)", String).PadRight(55) & vbTab &
+            sMessage = "Anzahl Beobachtungen (Säugetiere)".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountKategorie)
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Anzahl Beobachtungen (Vögel) wird ermittelt...")
             nCountKategorie = _Acc.DCount(qCnn, "*", sTablename, "ID_Kategorie = 4", 0, Nothing, True)
-            sMessage = CType("Anzahl Beobachtungen (Vögel)", String).PadRight(55) & vbTab &
+            sMessage = "Anzahl Beobachtungen (Vögel)".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountKategorie)
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Anzahl Beobachtungen (Wirbellose) wird ermittelt...")
             nCountKategorie = _Acc.DCount(qCnn, "*", sTablename, "ID_Kategorie = 5", 0, Nothing, True)
-            sMessage = CType("Anzahl Beobachtungen (Wirbellose)", String).PadRight(55) & vbTab &
+            sMessage = "Anzahl Beobachtungen (Wirbellose)".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountKategorie)
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Anzahl Beobachtungen (Pflanzen) wird ermittelt...")
             nCountKategorie = _Acc.DCount(qCnn, "*", sTablename, "ID_Kategorie = 6", 0, Nothing, True)
-            sMessage = CType("Anzahl Beobachtungen (Pflanzen)", String).PadRight(55) & vbTab &
+            sMessage = "Anzahl Beobachtungen (Pflanzen)".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountKategorie)
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Anzahl Beobachtungen (Pilze) wird ermittelt...")
             nCountKategorie = _Acc.DCount(qCnn, "*", sTablename, "ID_Kategorie = 7", 0, Nothing, True)
-            sMessage = CType("Anzahl Beobachtungen (Pilze)", String).PadRight(55) & vbTab &
+            sMessage = "Anzahl Beobachtungen (Pilze)".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountKategorie)
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
@@ -119,7 +119,7 @@ Public Class clsCheckData
             ' count gives the rows without a valid category. For example, 1,000 total and 990
             ' matching gives 10, marked with "!".
             nCountKategorie = _Acc.DCount(qCnn, "*", sTablename, "ID_Kategorie IN (1, 2, 3, 4, 5, 6, 7)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne gültige Kategorie", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne gültige Kategorie".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountTotal - nCountKategorie) & vbTab &
                        IIf(nCountTotal - nCountKategorie <> 0, "!", "")
 
@@ -132,7 +132,7 @@ Public Class clsCheckData
             RaiseEvent ProgressStep("Beobachtungen ohne gültige Kategorie...")
             ' 0 and NULL both count as missing.
             nCount = _Acc.DCount(qCnn, "*", sTablename, "ID_Art = 0 OR ID_Art IS NULL", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne Art (ID_Art nicht gefüllt)", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne Art (ID_Art nicht gefüllt)".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                        IIf(nCount > 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -141,7 +141,7 @@ Public Class clsCheckData
             ' LIKE '' without wildcards matches only the empty string, so values of spaces are not
             ' counted.
             nCount = _Acc.DCount(qCnn, "*", sTablename, "GUID_Daten IS NULL OR GUID_Daten LIKE ''", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne GUID_Daten", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne GUID_Daten".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                        IIf(nCount > 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -151,7 +151,7 @@ Public Class clsCheckData
             ' text form. Everything else is reported as invalid, including NULL, so the rows from
             ' the previous check show up here as well.
             nCount = _Acc.DCount(qCnn, "*", sTablename, "LEN(GUID_Daten) = 36 OR LEN(GUID_Daten) = 38", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne gültige GUID_Daten", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne gültige GUID_Daten".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountTotal - nCount) & vbTab &
                        IIf(nCountTotal - nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -167,7 +167,7 @@ Public Class clsCheckData
 
             ' Math.Abs makes a surplus on either side show as a positive count. The "!" is set
             ' whenever the two counts differ.
-            sMessage = CType("Negativnachweise ohne gültige Art", String).PadRight(55) & vbTab &
+            sMessage = "Negativnachweise ohne gültige Art".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(Math.Abs(nCount - nCount2)) & vbTab &
                        IIf(nCount - nCount2 <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -176,7 +176,7 @@ Public Class clsCheckData
             ' Each of the seven IDs belongs to the ID_Kategorie equal to its last digit. This
             ' counts rows whose ID_Art is one of them but does not match the row's category. Rows
             ' with a category outside 1 to 7 are never counted here.
-            Dim nSql As String =
+            Dim sCriteria As String =
                 "ID_Art IN (10000001, 10000002, 10000003, 10000004, 10000005, 10000006, 10000007) " &
                 "AND ((ID_Kategorie = 1 AND ID_Art <> 10000001) " &
                 "OR (ID_Kategorie = 2 AND ID_Art <> 10000002) " &
@@ -185,9 +185,9 @@ Public Class clsCheckData
                 "OR (ID_Kategorie = 5 AND ID_Art <> 10000005) " &
                 "OR (ID_Kategorie = 6 AND ID_Art <> 10000006) " &
                 "OR (ID_Kategorie = 7 AND ID_Art <> 10000007))"
-            nCount = _Acc.DCount(qCnn, "*", sTablename, nSql, 0, Nothing, True)
+            nCount = _Acc.DCount(qCnn, "*", sTablename, sCriteria, 0, Nothing, True)
 
-            sMessage = CType("Negativnachweise mit falscher ID_Art", String).PadRight(55) & vbTab &
+            sMessage = "Negativnachweise mit falscher ID_Art".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(Math.Abs(nCount)) & vbTab &
                        IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -196,7 +196,7 @@ Public Class clsCheckData
             RaiseEvent ProgressStep("Negativnachweise mit falscher ID_Art...")
 
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Datum IS NULL", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne Datum", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne Datum".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                        IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -205,7 +205,7 @@ Public Class clsCheckData
             ' This counts the rows ISDATE accepts, and the report shows total minus that. NULL
             ' dates therefore also land in this line, overlapping "ohne Datum".
             nCount = _Acc.DCount(qCnn, "*", sTablename, "ISDATE(Datum) <> 0", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne gültiges Datum", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne gültiges Datum".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCountTotal - nCount) & vbTab &
                        IIf(nCountTotal - nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -213,7 +213,7 @@ Public Class clsCheckData
             RaiseEvent ProgressStep("Beobachtungen ohne gültiges Datum...")
             ' NULL dates give a NULL year and are not counted here.
             nCount = _Acc.DCount(qCnn, "*", sTablename, "YEAR(Datum) < 1753", 0, Nothing, True)
-            sMessage = CType("Beobachtungen mit Datum vor dem 01.01.1753", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen mit Datum vor dem 01.01.1753".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                        IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -226,7 +226,7 @@ Public Class clsCheckData
 
             ' A zero on either axis counts as a missing coordinate, as does NULL.
             nCount = _Acc.DCount(qCnn, "*", sTablename, "X IS NULL OR X = 0 OR Y IS NULL OR Y = 0", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne gültige Koordinaten", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne gültige Koordinaten".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                        IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -234,7 +234,7 @@ Public Class clsCheckData
             RaiseEvent ProgressStep("Beobachtungen ohne gültige Koordinaten...")
             ' 0 and NULL both count as a missing EPSG code.
             nCount = _Acc.DCount(qCnn, "*", sTablename, "EPSG IS NULL OR EPSG = 0", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne EPSG", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne EPSG".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                        IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -242,7 +242,7 @@ Public Class clsCheckData
             RaiseEvent ProgressStep("Beobachtungen ohne EPSG...")
             ' Only NULL or an exact empty string is counted, the same as the GUID_Daten check.
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Ortsbezeichnung IS NULL OR Ortsbezeichnung LIKE ''", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne Ortsbezeichnung", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne Ortsbezeichnung".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                        IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -258,7 +258,7 @@ Public Class clsCheckData
             ' 0 counts, while Einheit NULL with ID_Einheit NULL does not. The same rule holds for
             ' the lookup checks below.
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Einheit <> '' AND (ID_Einheit IS NULL OR ID_Einheit = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordnete  Einheit", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordnete  Einheit".PadRight(55) & vbTab &
                         NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                         IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -266,14 +266,14 @@ Public Class clsCheckData
 
             RaiseEvent ProgressStep("Beobachtungen ohne zugeordnetes Verhalten...")
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Verhalten <> '' AND (ID_Verhalten IS NULL OR ID_Verhalten = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordnetes Verhalten", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordnetes Verhalten".PadRight(55) & vbTab &
                         NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                         IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Beobachtungen ohne zugeordneten Nachweistyp...")
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Nachweistyp <> '' AND (ID_Nachweistyp IS NULL OR ID_Nachweistyp = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordneten Nachweistyp", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordneten Nachweistyp".PadRight(55) & vbTab &
                        NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                        IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -281,7 +281,7 @@ Public Class clsCheckData
 
             RaiseEvent ProgressStep("Beobachtungen ohne zugeordnete Reproduktion...")
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Reproduktion <> '' AND (ID_Reproduktion IS NULL OR ID_Reproduktion = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordnete  Reproduktion", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordnete  Reproduktion".PadRight(55) & vbTab &
                         NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                         IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -289,7 +289,7 @@ Public Class clsCheckData
 
             RaiseEvent ProgressStep("Beobachtungen ohne zugeordnete Qualitaet...")
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Qualitaet <> '' AND (ID_Qualitaet IS NULL OR ID_Qualitaet = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordnete  Qualitaet", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordnete  Qualitaet".PadRight(55) & vbTab &
                         NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                         IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -297,14 +297,14 @@ Public Class clsCheckData
 
             RaiseEvent ProgressStep("Beobachtungen ohne zugeordnete Herausgabegenauigkeit...")
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Herausgabegenauigkeit <> '' AND (ID_Herausgabegenauigkeit IS NULL OR ID_Herausgabegenauigkeit = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordnete  Herausgabegenauigkeit", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordnete  Herausgabegenauigkeit".PadRight(55) & vbTab &
                         NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                         IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Beobachtungen ohne zugeordnete Verwendung...")
             nCount = _Acc.DCount(qCnn, "*", sTablename, "Verwendung <> '' AND (ID_Verwendung IS NULL OR ID_Verwendung = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordnete  Verwendung", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordnete  Verwendung".PadRight(55) & vbTab &
                         NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                         IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
@@ -312,14 +312,14 @@ Public Class clsCheckData
 
             RaiseEvent ProgressStep("Beobachtungen ohne zugeordnete GenauigkeitDatum")
             nCount = _Acc.DCount(qCnn, "*", sTablename, "GenauigkeitDatum <> '' AND (ID_GenauigkeitDatum IS NULL OR ID_GenauigkeitDatum = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordnete  GenauigkeitDatum", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordnete  GenauigkeitDatum".PadRight(55) & vbTab &
                         NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                         IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
 
             RaiseEvent ProgressStep("Beobachtungen ohne zugeordnete GenauigkeitAnzahl...")
             nCount = _Acc.DCount(qCnn, "*", sTablename, "GenauigkeitAnzahl <> '' AND (ID_GenauigkeitAnzahl IS NULL OR ID_GenauigkeitAnzahl = 0)", 0, Nothing, True)
-            sMessage = CType("Beobachtungen ohne zugeordnete  GenauigkeitAnzahl", String).PadRight(55) & vbTab &
+            sMessage = "Beobachtungen ohne zugeordnete  GenauigkeitAnzahl".PadRight(55) & vbTab &
                         NORNERIO.Standard.Components.clsGlobalFunctions.FormatTausendertrennzeichen(nCount) & vbTab &
                         IIf(nCount <> 0, "!", "")
             NORNERIO.Standard.Components.clsGlobalFunctions.WriteLineToFile(sPathLogFile, sMessage)
