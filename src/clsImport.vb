@@ -146,12 +146,12 @@ Public Class clsImport
         Dim qFields As New Collection
         Dim qUserFields As New Collection
 
-        Dim sSlqUpd As String
+        Dim sGUID_Import As String
         Dim qImportNachweis As New NORNERIO.MultiBaseCS.BaseClasses.clsImport(_App)
         Dim nAnzahlBeobachter As Integer, nAnzahlHerkunft As Integer, nAnzahlSammlung As Integer
         Dim List_GUID_Import As New List(Of String)
 
-        Dim datPlace As DateTime = DateTime.MinValue
+        Dim datBeoDate As DateTime = DateTime.MinValue
         Dim nEPSG As Integer
         Dim X_Coord As Double
         Dim Y_Coord As Double
@@ -222,7 +222,7 @@ Public Class clsImport
                 ' attached to every observation. Flag_Commit is only set after the last row has
                 ' been stored.
                 .Store()
-                sSlqUpd = .GUID_Import
+                sGUID_Import = .GUID_Import
             End With
 
             For Each qRow As DataRow In ds.Tables(0).Rows
@@ -260,7 +260,7 @@ Public Class clsImport
                     ' Rows without a species are not stored and get none of the values below.
                     If qObj.ID_Art = 0 Then
                     Else
-                        qObj.GUID_Import = sSlqUpd
+                        qObj.GUID_Import = sGUID_Import
 
                         'Welche Art?
                         If qFields.Contains("Art_wissenschaftlich".ToLower) Then
@@ -292,10 +292,10 @@ Public Class clsImport
                             nBeoJahr = 0
                             ' BEO_DATUM is text and is parsed with GetDateFromString; its result
                             ' is only taken when parsing succeeds.
-                            bOk = GetDateFromString(sBeoDate, datPlace, nBeoTag, nBeoMonat, nBeoJahr)
+                            bOk = GetDateFromString(sBeoDate, datBeoDate, nBeoTag, nBeoMonat, nBeoJahr)
                             If bOk Then
-                                If IsDate(datPlace) Then
-                                    qObj.Datum = datPlace
+                                If IsDate(datBeoDate) Then
+                                    qObj.Datum = datBeoDate
                                 End If
                             End If
                         End If
@@ -840,7 +840,7 @@ Public Class clsImport
                                Optional ByRef sError As String = "") As eImportResult
         Dim nCount As Integer = 0
         Dim nGesamtAnzahl As Integer
-        Dim sSql As String = "SELECT TOP " & CInt(50000) & " * FROM " & List.SourceTable
+        Dim sSql As String = "SELECT TOP " & 50000 & " * FROM " & List.SourceTable
         Dim bOk As Boolean
         Dim sDate As String
         Dim sBeoDate As String
@@ -856,7 +856,7 @@ Public Class clsImport
         Dim nAnzahlBeobachter As Integer, nAnzahlHerkunft As Integer, nAnzahlSammlung As Integer
         Dim List_GUID_Import As New List(Of String)
 
-        Dim datPlace As DateTime = DateTime.MinValue
+        Dim datBeoDate As DateTime = DateTime.MinValue
         Dim nEPSG As Integer
         Dim X_Coord As Double
         Dim Y_Coord As Double
@@ -992,10 +992,10 @@ Public Class clsImport
                                 nBeoTag = 0
                                 nBeoMonat = 0
                                 nBeoJahr = 0
-                                bOk = GetDateFromString(sBeoDate, datPlace, nBeoTag, nBeoMonat, nBeoJahr)
+                                bOk = GetDateFromString(sBeoDate, datBeoDate, nBeoTag, nBeoMonat, nBeoJahr)
                                 If bOk Then
-                                    If IsDate(datPlace) Then
-                                        qRow_Bea.Datum = datPlace
+                                    If IsDate(datBeoDate) Then
+                                        qRow_Bea.Datum = datBeoDate
                                     End If
                                 End If
                             End If
@@ -1654,11 +1654,11 @@ Public Class clsImport
         ' The query always reads tblDaten on the source connection; List.SourceTable only has to
         ' be set. DISTINCT folds rows of the same event that agree in all these columns.
         Dim sSql As String = "SELECT DISTINCT GUID_Ort, Datum, Monat, Jahr, GUID_Group, HERAUSGABEGENAUIGKEIT, Verwendung, Weitere_Beobachter, F_PROBESTELLEN_ID, GUID_Beobachter, X, Y, EPSG, F_BEHOERDE, F_LAGEBESCHREIBUNG, F_ABSCHNITT, F_STRECKEN_LAENGE, F_STRECKEN_BREITE, F_ANLASS, F_ANLASS_SONSTIGES, F_PROBESTELLEN_ID, F_GERAET, F_STROMART, F_FANGEFFEKTIVITAET, F_ERFASSUNGSTYP, F_BEMERKUNG FROM tblDaten"
-        Dim sDate As String
+        Dim sWert As String
         Dim sGuid As String = ""
         Dim qListFields As New Collection
         Dim qUserFields As New Collection
-        Dim qCacheGuidDaten As New List(Of String)
+        Dim qCacheGuidGroup As New List(Of String)
 
         Dim nEPSG As Integer, X_Coord As Double, Y_Coord As Double
 
@@ -1700,10 +1700,10 @@ Public Class clsImport
 
                     ' One event per GUID_Group: the first row wins, and later rows of that group
                     ' are skipped even when their values differ.
-                    If qCacheGuidDaten.Contains(FormatGUID_Std(qRow.Item("GUID_Group").ToString)) = True Then
+                    If qCacheGuidGroup.Contains(FormatGUID_Std(qRow.Item("GUID_Group").ToString)) = True Then
                         Continue For
                     End If
-                    qCacheGuidDaten.Add(FormatGUID_Std(qRow.Item("GUID_Group").ToString))
+                    qCacheGuidGroup.Add(FormatGUID_Std(qRow.Item("GUID_Group").ToString))
 
                     If qObj Is Nothing Then
                         qObj = New NORNERIO.MultiBaseCS.BaseClasses.clsAufnahme(_App, qRow.Item("GUID_Group").ToString)
@@ -1715,50 +1715,50 @@ Public Class clsImport
                     qObj.ID_Aufnahmetyp = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eAddInType.GarnitureFischerei
 
                     If qListFields.Contains("GUID_Ort".ToLower) Then
-                        sDate = NZ(qRow.Item("GUID_Ort"), "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("GUID_Ort"), "")
+                        If NZ(sWert, "").ToString <> "" Then
                             qObj.GUID_Ort = CStr(qRow.Item("GUID_Ort"))
                         End If
                     End If
 
                     If qListFields.Contains("GUID_Beobachter".ToLower) Then
-                        sDate = NZ(qRow.Item("GUID_Beobachter").ToString, "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("GUID_Beobachter").ToString, "")
+                        If NZ(sWert, "").ToString <> "" Then
                             qObj.GUID_Beobachter = qRow.Item("GUID_Beobachter").ToString
                         End If
                     End If
 
                     If qListFields.Contains("Weitere_Beobachter".ToLower) Then
-                        sDate = NZ(qRow.Item("Weitere_Beobachter"), "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("Weitere_Beobachter"), "")
+                        If NZ(sWert, "").ToString <> "" Then
                             qObj.WeitereBeobachter = CStr(qRow.Item("Weitere_Beobachter"))
                         End If
                     End If
 
                     If qListFields.Contains("Datum".ToLower) Then
-                        sDate = NZ(qRow.Item("Datum"), "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("Datum"), "")
+                        If NZ(sWert, "").ToString <> "" Then
                             qObj.Datum = CDate(NZ(qRow.Item("Datum"), 0))
                         End If
                     End If
 
                     If qListFields.Contains("F_Abschnitt".ToLower) Then
-                        sDate = NZ(qRow.Item("F_Abschnitt"), "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("F_Abschnitt"), "")
+                        If NZ(sWert, "").ToString <> "" Then
                             qObj.Abschnitt = CStr(qRow.Item("F_Abschnitt"))
                         End If
                     End If
 
                     If qListFields.Contains("F_Bemerkung".ToLower) Then
-                        sDate = NZ(qRow.Item("F_Bemerkung"), "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("F_Bemerkung"), "")
+                        If NZ(sWert, "").ToString <> "" Then
                             qObj.Bemerkung = CStr(qRow.Item("F_Bemerkung"))
                         End If
                     End If
 
                     If qListFields.Contains("F_Lagebeschreibung".ToLower) Then
-                        sDate = NZ(qRow.Item("F_Lagebeschreibung"), "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("F_Lagebeschreibung"), "")
+                        If NZ(sWert, "").ToString <> "" Then
                             qObj.Lagebeschreibung = CStr(qRow.Item("F_Lagebeschreibung"))
                         End If
                     End If
@@ -1871,15 +1871,15 @@ Public Class clsImport
                     End If
 
                     If qListFields.Contains("F_Anlass_sonstiges".ToLower) Then
-                        sDate = NZ(qRow.Item("F_Anlass_sonstiges"), "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("F_Anlass_sonstiges"), "")
+                        If NZ(sWert, "").ToString <> "" Then
                             qObj.Details.Add(125, NZ(qRow.Item("F_Anlass_sonstiges").ToString, ""), 0)
                         End If
                     End If
 
                     If qListFields.Contains("F_Fangeffektivitaet".ToLower) Then
-                        sDate = NZ(qRow.Item("F_Fangeffektivitaet"), "")
-                        If NZ(sDate, "").ToString <> "" Then
+                        sWert = NZ(qRow.Item("F_Fangeffektivitaet"), "")
+                        If NZ(sWert, "").ToString <> "" Then
                             ' The value is stored both as text and as selection ID after integer
                             ' conversion, so '3' gives '3' and 3. Text that is not numeric throws
                             ' and ends the import.
