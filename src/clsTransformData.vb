@@ -1665,43 +1665,42 @@ Public Class clsTransformData
 
         ' Runs a SQL script through ImportSQLFile and turns the outcome into a German message in
         ' ResultMsg. The eImportResult returned is passed through unchanged from ImportSQLFile.
-        Dim ErrorItem As Integer
-        Dim ExecutedCommands As Integer = 0
+        Dim ExecutedCommands As Integer
+        Dim ErrorItem As Integer = 0
         Dim ErrorSQL As String = ""
         Dim ErrorMsg As String = ""
         Dim sbResultMsg As New System.Text.StringBuilder
         Dim result As eImportResult
 
-        ' The arguments are positional. The local ExecutedCommands receives ImportSQLFile's
-        ' ErrorItem, which is the 1-based position of the failing statement. The local ErrorItem
-        ' receives its nResult, which is the number of statements executed. The checks below read
-        ' both variables with those meanings.
+        ' The arguments are positional: ErrorItem receives the 1-based position of the failing
+        ' statement, and ExecutedCommands receives ImportSQLFile's nResult, the number of
+        ' statements executed.
         result = ImportSQLFile(qCnn,
                                FileName,
                                UseTransaction,
                                CommandTimeOut,
-                               ExecutedCommands,
+                               ErrorItem,
                                ErrorSQL,
-                               ErrorItem)
+                               ExecutedCommands)
 
-        ' ExecutedCommands is 0 here whenever no statement failed. That includes a cancel, a
-        ' missing file, an empty script and a null connection. ErrorItem then holds the executed
-        ' count, and a count of 0 or less produces the failure text. Example: a script whose 12
-        ' statements all run gives ErrorItem 12 and the plural message.
-        If ExecutedCommands = 0 Then
-            Select Case ErrorItem
+        ' ErrorItem is 0 here whenever no statement failed. That includes a cancel, a missing
+        ' file, an empty script and a null connection. A count of 0 or less then produces the
+        ' failure text. Example: a script whose 12 statements all run gives ExecutedCommands 12
+        ' and the plural message.
+        If ErrorItem = 0 Then
+            Select Case ExecutedCommands
                 Case Is <= 0
                     sbResultMsg.Append("Die Abarbeitung der SQL-Datei war nicht erfolgreich.")
                 Case 1
                     sbResultMsg.Append("Es wurde 1 SQL-Befehl erfolgreich ausgeführt.")
                 Case Else
-                    sbResultMsg.Append("Es wurden " & FormatTausendertrennzeichen(ErrorItem) & " SQL-Befehle erfolgreich ausgeführt.")
+                    sbResultMsg.Append("Es wurden " & FormatTausendertrennzeichen(ExecutedCommands) & " SQL-Befehle erfolgreich ausgeführt.")
             End Select
         Else
             sbResultMsg.Append("Die Abarbeitung der SQL-Datei war nicht erfolgreich.")
             sbResultMsg.Append(vbCrLf & vbCrLf)
             sbResultMsg.Append("Fehlerhaftes SQL-Statement: " & vbCrLf & vbCrLf)
-            sbResultMsg.Append("Nummer: " & ExecutedCommands & vbCrLf & vbCrLf)
+            sbResultMsg.Append("Nummer: " & ErrorItem & vbCrLf & vbCrLf)
             ' This collapses runs of spaces for display, one pass per run width. Example: 9 spaces
             ' become 5 after the first Replace, then 2, then 1.
             sbResultMsg.Append("SQL-Statement: " & vbCrLf & ErrorSQL.Replace("     ", " ").Replace("    ", " ").Replace("   ", " ").Replace("  ", " ") & vbCrLf & vbCrLf)
@@ -1959,28 +1958,28 @@ Public Class clsTransformData
             RaiseEvent StartProgress(0, nLen, "Orte werden in Zieldatenbank angelegt...")
             Application.DoEvents()
 
-            Dim dBreite As Integer      ' X 
-            Dim dLaenge As Integer      ' Y 
+            Dim nX As Integer
+            Dim nY As Integer
             Dim sToleranz As String
             Dim sGewaesserTyp As String
-            Dim dStrecke As Integer
-            Dim dFlaeche As Integer
+            Dim nProbestellenBreite As Integer
+            Dim nProbestellenLaenge As Integer
 
             For Each dr As DataRow In dsDaten.Tables(0).Rows
                 If CancelImport Then Return eImportResult.Benutzerabbruch
 
                 With dr
 
-                    ' dBreite and dLaenge are Integer, so a fractional X or Y is rounded to a
+                    ' nX and nY are Integer, so a fractional X or Y is rounded to a
                     ' whole number for the new place. The WHERE below still matches rows by their
                     ' unconverted X and Y.
-                    dBreite = NZ(.Item("x").ToString, 0)
-                    dLaenge = NZ(.Item("y").ToString, 0)
+                    nX = NZ(.Item("x").ToString, 0)
+                    nY = NZ(.Item("y").ToString, 0)
                     sToleranz = NZ(.Item("Toleranz").ToString, "")
                     sGewaesserTyp = NZ(.Item("G_GEWASESSERTYP").ToString, "")
 
-                    dFlaeche = NZ(.Item("G_PROBESTELLEN_LAENGE"), 0)
-                    dStrecke = NZ(.Item("G_PROBESTELLEN_BREITE"), 0)
+                    nProbestellenLaenge = NZ(.Item("G_PROBESTELLEN_LAENGE"), 0)
+                    nProbestellenBreite = NZ(.Item("G_PROBESTELLEN_BREITE"), 0)
 
                     sGUID = System.Guid.NewGuid.ToString()
                     ' A new GUID is made for each distinct row. Each distinct combination of the
@@ -1995,7 +1994,7 @@ Public Class clsTransformData
                         oOrt.Ortsbezeichnung = "Ohne Ortsbezeichnung"
                     End If
 
-                    oOrt.SetNewOrt(dBreite, dLaenge, 31467)
+                    oOrt.SetNewOrt(nX, nY, 31467)
                     oOrt.Mapping_ID_Ortstyp_Add(18) ' Datensätze in diesem Format sind immer Punktkoordinate mit Gebiet
 
                     ' These text-to-ID pairs are the same as those in the ID_Toleranz updates of
@@ -2061,8 +2060,8 @@ Public Class clsTransformData
                                         .Item("Y"),
                                         NZ(.Item("Toleranz").ToString, "").ToString,
                                         NZ(.Item("G_PROBESTELLEN_ID").ToString, "").ToString,
-                                        dFlaeche,
-                                        dStrecke,
+                                        nProbestellenLaenge,
+                                        nProbestellenBreite,
                                         NZ(.Item("G_ABSCHNITT").ToString, "").ToString,
                                         NZ(.Item("G_GEWASESSERTYP").ToString, "").ToString)
                 End With
