@@ -322,8 +322,8 @@ Public Class frmMain
                 ' The table name and both flags are not reset on each pass, so each case must set
                 ' every value it needs. A case placed after 46 would otherwise inherit
                 ' bCreateADresse = True.
-                Case 45 : nID_Datenbankherkunft = eID_tblDaten.IMPORT_AVH_MDB_45 : sGUID_Datenbankherkunft = clsDatenbankherkunftData.GUID_Datenbankherkunft(nID_Datenbankherkunft) : sSourceTable = "tblDaten" : bCreateAufnahme = True
-                Case 46 : nID_Datenbankherkunft = eID_tblDaten.IMPORT_MOZART_ACCESS : sGUID_Datenbankherkunft = clsDatenbankherkunftData.GUID_Datenbankherkunft(nID_Datenbankherkunft) : sSourceTable = "tblDaten" : bCreateAufnahme = True : bCreateADresse = True
+                Case eID_tblDaten.IMPORT_AVH_MDB_45 : nID_Datenbankherkunft = eID_tblDaten.IMPORT_AVH_MDB_45 : sGUID_Datenbankherkunft = clsDatenbankherkunftData.GUID_Datenbankherkunft(nID_Datenbankherkunft) : sSourceTable = "tblDaten" : bCreateAufnahme = True
+                Case eID_tblDaten.IMPORT_MOZART_ACCESS : nID_Datenbankherkunft = eID_tblDaten.IMPORT_MOZART_ACCESS : sGUID_Datenbankherkunft = clsDatenbankherkunftData.GUID_Datenbankherkunft(nID_Datenbankherkunft) : sSourceTable = "tblDaten" : bCreateAufnahme = True : bCreateADresse = True
 
             End Select
 
@@ -383,7 +383,7 @@ Public Class frmMain
 
             MyPage = .AddTab("Funktionen", eMenu.cRibbon_Group_Functions, "TabFunktionen", "F", "Register Funktionen", "Funktionen", AccessibleRole.PageTab, True)
 
-            MyGroup = .AddGroup(MyPage, "Funktionen", 1000, 0, eIcons32.BlankPage32, "Enthält die Prüf- und Vorbereitungsschritte für die Quell-Datenbank", True)
+            MyGroup = .AddGroup(MyPage, "Funktionen", eMenu.cRibbon_Group_Functions, 0, eIcons32.BlankPage32, "Enthält die Prüf- und Vorbereitungsschritte für die Quell-Datenbank", True)
 
             .AddBigButton(MyGroup, "Datenbank" & vbNewLine & "prüfen", eMenu.cCheckDataBase, 0, eIcons16.Datenbank16, eIcons32.Datenbank32, "Prüft die Quell-Datenbank auf fehlende Felder und legt für alle Felder Indizes an.", "Datenbank prüfen", Keys.None, "", BarItemVisibility.Always, True, AddressOf Menu_Clicked)
 
@@ -403,7 +403,7 @@ Public Class frmMain
 
             .AddBigButton(MyGroup, "Ausgangsdaten" & vbNewLine & "prüfen", eMenu.cCheckData, 0, eIcons16.Kontrollieren16, eIcons32.Kontrollieren32, "Prüft die angegebene Quell-Datenbank auf Plausibilität.", "Ausgangsdaten prüfen", Keys.None, "", BarItemVisibility.Always, True, AddressOf Menu_Clicked, True)
 
-            MyGroup = .AddGroup(MyPage, "Import", 1002, 0, eIcons32.BlankPage32, "Startet den Bulk-Import oder bricht den laufenden Vorgang ab", True)
+            MyGroup = .AddGroup(MyPage, "Import", eMenu.cRibbon_Group_Cancel, 0, eIcons32.BlankPage32, "Startet den Bulk-Import oder bricht den laufenden Vorgang ab", True)
 
             .AddBigButton(MyGroup, "Bulk-Import" & vbNewLine & "starten", eMenu.cBulkImport, 0, eIcons16.Import16, eIcons32.Import32, "Startet den Bulk-Import in die angegebene Ziel-Datenbank.", "Bulk-Import starten", Keys.None, "", BarItemVisibility.Always, True, AddressOf Menu_Clicked)
 
@@ -1506,13 +1506,13 @@ Public Class frmMain
     Private Sub ShowErrorMessage(ByRef exc As Exception, Optional sDebugInfo As String = "")
 
         Dim MyFrame As StackFrame
-        Dim MyStrackTrace As New StackTrace
+        Dim MyStackTrace As New StackTrace
         Dim sMethodName As String = ""
         Dim sModulFullname As String = ""
         Dim sErrorMessage As String = ""
         Dim sDetails As String = ""
-        Dim sStackTrace As New Text.StringBuilder
-        Dim sSku As New Text.StringBuilder
+        Dim sUrsachen As New Text.StringBuilder
+        Dim sAufrufliste As New Text.StringBuilder
         Dim bStackEnd As Boolean = False
 
         Dim MyException As Exception = exc
@@ -1521,11 +1521,11 @@ Public Class frmMain
 
             ' Frame 1 is the caller of this method, normally Menu_Clicked. Its name and type are
             ' what gets logged, not the method that actually threw.
-            MyFrame = MyStrackTrace.GetFrame(1)
+            MyFrame = MyStackTrace.GetFrame(1)
             sMethodName = MyFrame.GetMethod.Name
             sModulFullname = MyFrame.GetMethod.ReflectedType.FullName
 
-            sSku.Append(exc.StackTrace.ToString())
+            sAufrufliste.Append(exc.StackTrace.ToString())
 
             While Not bStackEnd
 
@@ -1535,21 +1535,21 @@ Public Class frmMain
                         ' Each inner message is added only once, in order from the first inner
                         ' exception down to the deepest. The outer message is not in this list
                         ' because it is the dialog's main text.
-                        If Not sStackTrace.ToString.Contains(MyException.InnerException.Message) Then     'Einmal hochstufen reicht
-                            If sStackTrace.Length > 0 Then
-                                sStackTrace.Append(vbNewLine)
+                        If Not sUrsachen.ToString.Contains(MyException.InnerException.Message) Then     'Einmal hochstufen reicht
+                            If sUrsachen.Length > 0 Then
+                                sUrsachen.Append(vbNewLine)
                             End If
-                            sStackTrace.Append(MyException.InnerException.Message)
+                            sUrsachen.Append(MyException.InnerException.Message)
                         End If
 
 
-                        If sSku.Length > 0 Then
-                            sSku.Insert(0, vbNewLine)
+                        If sAufrufliste.Length > 0 Then
+                            sAufrufliste.Insert(0, vbNewLine)
                         End If
 
                         ' Each inner trace is put in front of what came before, so the text runs
                         ' from the innermost exception's trace to the outer one's.
-                        sSku.Insert(0, MyException.InnerException.StackTrace)
+                        sAufrufliste.Insert(0, MyException.InnerException.StackTrace)
 
                         MyException = MyException.InnerException
                     Else
@@ -1562,17 +1562,17 @@ Public Class frmMain
 
             End While
 
-            If sStackTrace.Length > 0 Then
-                sErrorMessage = "Ursache:" & vbNewLine & sStackTrace.ToString()
+            If sUrsachen.Length > 0 Then
+                sErrorMessage = "Ursache:" & vbNewLine & sUrsachen.ToString()
             End If
 
             Dim sPreviousFunction As String = ""
 
-            If sSku.Length > 0 Then
+            If sAufrufliste.Length > 0 Then
 
-                Dim aryCall As String() = Split(sSku.ToString, vbNewLine)
+                Dim aryCall As String() = Split(sAufrufliste.ToString, vbNewLine)
 
-                sSku.Clear()
+                sAufrufliste.Clear()
 
                 ' The combined traces are read bottom-up, so the call list starts at the outermost
                 ' caller of the outer exception and ends at the deepest frame of the innermost
@@ -1593,10 +1593,10 @@ Public Class frmMain
                     End If
 
                     If sPreviousFunction <> sFunction Then
-                        If sSku.Length > 0 Then
-                            sSku.Append(vbNewLine)
+                        If sAufrufliste.Length > 0 Then
+                            sAufrufliste.Append(vbNewLine)
                         End If
-                        sSku.Append(sFunction)
+                        sAufrufliste.Append(sFunction)
                     End If
 
                     sPreviousFunction = sFunction
@@ -1605,8 +1605,8 @@ Public Class frmMain
 
             End If
 
-            If sSku.Length > 0 Then
-                sDetails = "Aufrufliste: " & vbNewLine & sSku.ToString
+            If sAufrufliste.Length > 0 Then
+                sDetails = "Aufrufliste: " & vbNewLine & sAufrufliste.ToString
             End If
 
             ' The cursor is reset before the dialog so that no wait cursor stays on screen behind
@@ -1618,7 +1618,7 @@ Public Class frmMain
 
             ' _App is still Nothing when the failure came before any step called InitApplication;
             ' the error is then shown but not logged.
-            _App?.AddErrorLog(exc.Message, sModulFullname, sMethodName, sStackTrace.ToString, sSku.ToString, sDebugInfo)
+            _App?.AddErrorLog(exc.Message, sModulFullname, sMethodName, sUrsachen.ToString, sAufrufliste.ToString, sDebugInfo)
 
         Catch ex As Exception
             ' do nothing

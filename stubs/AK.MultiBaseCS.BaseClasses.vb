@@ -17,11 +17,11 @@ Namespace Global.AK.MultiBaseCS.BaseClasses
         ''' <summary>
         ''' Appends the error to ErrorLog.txt beside the program: it is called after the target is closed.
         ''' </summary>
-        Public Sub AddErrorLog(ByVal Message As String, ByVal ModulFullname As String, ByVal MethodName As String, ByVal StackTrace As String, ByVal CallList As String, ByVal DebugInfo As String)
+        Public Sub AddErrorLog(ByVal Message As String, ByVal ModulFullname As String, ByVal MethodName As String, ByVal Causes As String, ByVal CallList As String, ByVal DebugInfo As String)
             Dim sFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ErrorLog.txt")
             WriteLogLineToFile(sFile, Message)
             WriteLineToFile(sFile, ModulFullname & "." & MethodName)
-            WriteLineToFile(sFile, StackTrace)
+            WriteLineToFile(sFile, Causes)
             WriteLineToFile(sFile, CallList)
             WriteLineToFile(sFile, DebugInfo)
         End Sub
