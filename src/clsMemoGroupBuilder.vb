@@ -62,11 +62,11 @@ Public Class clsMemoGroupBuilder
     End Function
 
     Public Function GetGroup(nGruppe As Integer) As String
-        Return oSB(nGruppe).oTag.ToString
+        Return oSB(nGruppe).oTag
     End Function
 
     Public Function GetBlock(nGruppe As Integer, ByRef sGruppe As String) As String
-        sGruppe = oSB(nGruppe).oTag.ToString
+        sGruppe = oSB(nGruppe).oTag
         Return oSB(nGruppe).oStringBuilder.ToString
     End Function
 

@@ -1586,7 +1586,7 @@ Public Class frmMain
                     ' Each call-list line loses its first character and everything from "(" on,
                     ' then the German "bei " prefix; for example "   bei Ns.Cls.Run(String s)"
                     ' becomes "Ns.Cls.Run". Repeats that follow each other are kept once.
-                    Dim sFunction As String = aryCall(i).ToString.Substring(1, aryCall(i).IndexOf("(") - 1).Trim
+                    Dim sFunction As String = aryCall(i).Substring(1, aryCall(i).IndexOf("(") - 1).Trim
 
                     If sFunction.StartsWith("bei ") Then
                         sFunction = sFunction.Substring(4).Trim
