@@ -840,7 +840,7 @@ Public Class clsImport
                                Optional ByRef sError As String = "") As eImportResult
         Dim nCount As Integer = 0
         Dim nGesamtAnzahl As Integer
-        Dim sSql As String = "SELECT TOP " & 50000 & " * FROM " & List.SourceTable
+        Dim sSql As String = "SELECT TOP 50000 * FROM " & List.SourceTable
         Dim bOk As Boolean
         Dim sDate As String
         Dim sBeoDate As String
